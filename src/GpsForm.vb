@@ -1,0 +1,624 @@
+Imports System.IO
+Imports System.IO.Ports
+Imports System.Threading
+Imports System.Net.Sockets
+Imports System.Runtime.InteropServices
+Imports System.Net.Mail
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public Class GpsForm
+    Inherits System.Windows.Forms.Form
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    ''' <summary>
+    ''' Controls declared WithEvents: every Handles clause on one of these names follows whatever
+    ''' instance the field holds, so assigning a new control moves its handlers with it, and setting
+    ''' the field to Nothing detaches them.
+    ''' </summary>
+    Friend WithEvents bmenu As System.Windows.Forms.PictureBox
+    Friend WithEvents saytxt As System.Windows.Forms.Label
+    Friend WithEvents desti As System.Windows.Forms.PictureBox
+    Friend WithEvents RgiButton As System.Windows.Forms.PictureBox
+    Friend WithEvents trace As System.Windows.Forms.Label
+    Friend WithEvents ZoomButton As System.Windows.Forms.PictureBox
+    Friend WithEvents CancelButton As System.Windows.Forms.PictureBox
+    Friend WithEvents QuitButton As System.Windows.Forms.PictureBox
+    Friend WithEvents DirectionsButton As System.Windows.Forms.PictureBox
+    Friend WithEvents butsearch As System.Windows.Forms.PictureBox
+    Friend WithEvents butcat As System.Windows.Forms.PictureBox
+    Friend WithEvents MapPicture As System.Windows.Forms.PictureBox
+    Friend WithEvents dtropt As System.Windows.Forms.CheckBox
+    ''' <summary>
+    ''' SerialPort raises DataReceived and ErrorReceived on a thread-pool thread, not the UI thread,
+    ''' so a handler for this port must go through Invoke or BeginInvoke before it touches any
+    ''' control on the form.
+    ''' </summary>
+    Friend WithEvents comm1 As System.IO.Ports.SerialPort
+    Friend WithEvents dialbut As System.Windows.Forms.Button
+    Friend WithEvents dialbut2 As System.Windows.Forms.Button
+    ''' <summary>
+    ''' A Windows Forms timer ticks on the UI thread through the message loop, so a slow Tick
+    ''' handler freezes the form, and ticks cannot overlap unless the handler pumps messages itself.
+    ''' </summary>
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents bbusy As System.Windows.Forms.Button
+    Friend WithEvents dsize As System.Windows.Forms.Label
+    Friend WithEvents comrate As System.Windows.Forms.TextBox
+    Friend WithEvents recftxt As System.Windows.Forms.TextBox
+    Friend WithEvents compars As System.Windows.Forms.TextBox
+    Friend WithEvents sendcmd As System.Windows.Forms.Button
+    Friend WithEvents sendtxt As System.Windows.Forms.TextBox
+    Friend WithEvents inbox As System.Windows.Forms.TextBox
+    Friend WithEvents poscmd As System.Windows.Forms.Button
+    Friend WithEvents LatLonButton As System.Windows.Forms.Button
+    Friend WithEvents OkButton As System.Windows.Forms.Button
+    Friend WithEvents comcmd As System.Windows.Forms.Button
+    Friend WithEvents hangupbut As System.Windows.Forms.Button
+    Friend WithEvents Timer2 As System.Windows.Forms.Timer
+    Friend WithEvents compars2 As System.Windows.Forms.TextBox
+    Friend WithEvents comcmd2 As System.Windows.Forms.Button
+    ''' <summary>
+    ''' Same threading rule as comm1: events from this second port arrive off the UI thread.
+    ''' </summary>
+    Friend WithEvents comm2 As System.IO.Ports.SerialPort
+    Friend WithEvents CarPicture As System.Windows.Forms.PictureBox
+    Friend WithEvents instru As System.Windows.Forms.PictureBox
+    Friend WithEvents butmaint As System.Windows.Forms.PictureBox
+    Friend WithEvents butunits As System.Windows.Forms.PictureBox
+    Friend WithEvents butdials As System.Windows.Forms.PictureBox
+    Friend WithEvents butlang As System.Windows.Forms.PictureBox
+    Friend WithEvents buthome As System.Windows.Forms.PictureBox
+    Friend WithEvents brecordi As System.Windows.Forms.PictureBox
+    Friend WithEvents UsButton As System.Windows.Forms.Button
+    Friend WithEvents CopyrightBox As System.Windows.Forms.PictureBox
+    Friend WithEvents gps2myplacesnam As System.Windows.Forms.TextBox
+    Friend WithEvents LogoPicture As System.Windows.Forms.PictureBox
+    Friend WithEvents helpptr As System.Windows.Forms.Button
+    Friend WithEvents lastkey As System.Windows.Forms.Label
+    Friend WithEvents regtext As System.Windows.Forms.TextBox
+    Friend WithEvents keycodet As System.Windows.Forms.TextBox
+    Friend WithEvents RegisterButton As System.Windows.Forms.Button
+    Friend WithEvents bhomeg As System.Windows.Forms.PictureBox
+    Friend WithEvents bhomed As System.Windows.Forms.PictureBox
+    Friend WithEvents butmypg As System.Windows.Forms.PictureBox
+    Friend WithEvents butmypd As System.Windows.Forms.PictureBox
+    Friend WithEvents snoopy As System.Windows.Forms.PictureBox
+    Friend WithEvents whatmenu As System.Windows.Forms.PictureBox
+    Friend WithEvents curpos As System.Windows.Forms.PictureBox
+    Friend WithEvents Timer3 As System.Windows.Forms.Timer
+    Friend WithEvents bdeson As System.Windows.Forms.PictureBox
+    Friend WithEvents bdesoff As System.Windows.Forms.PictureBox
+    Friend WithEvents findspot As System.Windows.Forms.PictureBox
+    Friend WithEvents BUTMAP As System.Windows.Forms.PictureBox
+    Friend WithEvents MapGpsButton As System.Windows.Forms.PictureBox
+    Friend WithEvents BMAPDES As System.Windows.Forms.PictureBox
+    Friend WithEvents MapGpsDesButton As System.Windows.Forms.PictureBox
+    Friend WithEvents BMAPFIND As System.Windows.Forms.PictureBox
+    Friend WithEvents mapmodeptr As System.Windows.Forms.Button
+    Friend WithEvents zoomptr As System.Windows.Forms.Button
+    Friend WithEvents DeleteMyPlacePicture As System.Windows.Forms.PictureBox
+    Friend WithEvents bwhatpage As System.Windows.Forms.Button
+    Friend WithEvents dialstat As System.Windows.Forms.Button
+    Friend WithEvents GpsFindCommand As System.Windows.Forms.Button
+    Friend WithEvents moreinfo As System.Windows.Forms.PictureBox
+    Friend WithEvents moreinfobgd As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome1 As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome2 As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome3 As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome4 As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome5 As System.Windows.Forms.PictureBox
+    Friend WithEvents bhome6 As System.Windows.Forms.PictureBox
+    Friend WithEvents talkmenu As System.Windows.Forms.PictureBox
+    Friend WithEvents TalkWawButton As System.Windows.Forms.PictureBox
+    Friend WithEvents btalkvel As System.Windows.Forms.PictureBox
+    Friend WithEvents btalktod As System.Windows.Forms.PictureBox
+    Friend WithEvents btalketa As System.Windows.Forms.PictureBox
+    Friend WithEvents btalkalt As System.Windows.Forms.PictureBox
+    Friend WithEvents TalkGeoButton As System.Windows.Forms.PictureBox
+    Friend WithEvents resetcmd As System.Windows.Forms.Button
+    Friend WithEvents butmyph As System.Windows.Forms.PictureBox
+    Friend WithEvents opennmefile As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents filecmd As System.Windows.Forms.Button
+    Friend WithEvents MainMenu1 As System.Windows.Forms.MainMenu
+    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem6 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem7 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem8 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem9 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem10 As System.Windows.Forms.MenuItem
+    Friend WithEvents MenuItem11 As System.Windows.Forms.MenuItem
+    Friend WithEvents BUTREC As System.Windows.Forms.PictureBox
+    Friend WithEvents butstop As System.Windows.Forms.PictureBox
+    Friend WithEvents BUTPLAY As System.Windows.Forms.PictureBox
+    Friend WithEvents BUTPAUSE As System.Windows.Forms.PictureBox
+    Friend WithEvents BUTRWD As System.Windows.Forms.PictureBox
+    Friend WithEvents BUTFWD As System.Windows.Forms.PictureBox
+    Friend WithEvents ApplyButton As System.Windows.Forms.Button
+    Friend WithEvents apwindt As System.Windows.Forms.TextBox
+    Friend WithEvents lplate As System.Windows.Forms.PictureBox
+    Friend WithEvents YesButton As System.Windows.Forms.Button
+    Friend WithEvents NoButton As System.Windows.Forms.Button
+
+#Region "Common part"
+    ''' <summary>
+    ''' SystemParametersInfo actions for the battery and external-power idle timeouts; the GET
+    ''' actions write the current value back through lpvParam, which is why that parameter is ByRef.
+    ''' </summary>
+    Public Const SPI_SETBATTERYIDLETIMEOUT As Integer = 251
+    Public Const SPI_GETBATTERYIDLETIMEOUT As Integer = 252
+    Public Const SPI_SETEXTERNALIDLETIMEOUT As Integer = 253
+    Public Const SPI_GETEXTERNALIDLETIMEOUT As Integer = 254
+    ''' <summary>
+    ''' Coredll.dll is the Windows CE system library. A Declare is bound on its first call, not when
+    ''' the form loads, so on a system without this library only the call itself throws
+    ''' DllNotFoundException. The function returns zero on failure.
+    ''' </summary>
+    Public Declare Function SystemParametersInfo Lib "Coredll.dll" Alias "SystemParametersInfoW" (ByVal uAction As Integer, ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As Integer
+
+    ''' <summary>
+    ''' These flags are combined with Or into the third PlaySound argument. A Const without As takes
+    ''' the type of its literal, Integer here.
+    ''' </summary>
+    Public Const SND_SYNC = &H0 ' play synchronously (default)
+    Public Const SND_ASYNC = &H1 ' play asynchronously
+    Public Const SND_NODEFAULT = &H2 ' silence (!default) if sound not found
+    Public Const SND_MEMORY = &H4 ' pszSound points to a memory file
+    Public Const SND_LOOP = &H8 ' loop the sound until next sndPlaySound
+    Public Const SND_NOSTOP = &H10 ' don't stop any currently playing sound
+    Public Const SND_ALIAS = &H10000 ' name is a Win.ini [sounds] entry
+    Public Const SND_ALIAS_ID = &H110000 ' name is a WIN.INI [sounds] entry identifier
+    Public Const SND_FILENAME = &H20000 ' name is a file name
+    ''' <summary>
+    ''' &amp;H40004 is &amp;H40000 Or SND_MEMORY (&amp;H4), so testing a flag word with And
+    ''' SND_MEMORY is also true when SND_RESOURCE is set.
+    ''' </summary>
+    Public Const SND_RESOURCE = &H40004
+    ''' <summary>
+    ''' With SND_FILENAME the first argument is a path to a wave file, and SND_NODEFAULT turns a
+    ''' missing file into silence instead of the system default sound. SND_ASYNC returns at once,
+    ''' while SND_SYNC blocks the calling thread, the UI thread if called from a handler, until the
+    ''' sound ends. The result is False when nothing could be played.
+    ''' </summary>
+    Public Declare Function PlaySound Lib "coredll.dll" (ByVal filename As String, ByVal hmodule As Long, ByVal dword As Integer) As Boolean
+
+    ''' <summary>
+    ''' Synthesises a key press or release as though it came from the keyboard; a Declare inside a
+    ''' class with no access modifier is Public.
+    ''' </summary>
+    Declare Sub keybd_event Lib "coredll.dll" (ByVal bVK As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    ''' <summary>
+    ''' String fields start as Nothing. The &amp; operator and Len treat Nothing like an empty
+    ''' string, but calling an instance member such as Length or Trim on one throws
+    ''' NullReferenceException.
+    ''' </summary>
+    Private mextras As String
+    Private skip22 As Integer
+    Private _dataPath As String
+    Private dwidth As Integer
+    Private lastdwidth As Integer
+    Private dheight As Integer
+    Private gotdispsize As Integer
+    Private _vgaFactor As Single
+    Private bsize As Single
+    Private chafac As Single
+    Private dmode As Integer
+    Private dmodewas As Integer
+    Private lastdmode As Integer
+    Private lastdmodemore As Integer
+    Private _bitmapWidth As Integer
+    Private _bitmapHeight As Integer
+    Private mapdw As Integer
+    Private mapdh As Integer
+    Private _originalBitmapWidth As Integer
+    Private _originalBitmapHeight As Integer
+    Private nmea As String
+    Private nmea2 As String
+    Private mapmode As Integer
+    Private hasbeenoff As Integer
+    Private regtxt As String
+    Private pcidt As String
+    Private unreg As Integer
+    Private pcid As Long
+    Private tversion As String
+
+    Private gpsfindon As Integer
+
+    Private _gpsLogFilter As String
+    Private altavail As Integer
+    Private altm As Integer
+    Private altft As Integer
+    Private nsats As Integer
+
+    Private onmetrica As Integer
+    Private climbrate As Single
+    Private Declare Function GetDC Lib "user32" (ByVal hWnd As Long) As Long
+    ''' <summary>
+    ''' dwRop is the raster-operation code that decides how source and destination pixels are
+    ''' combined.
+    ''' </summary>
+    Private Declare Function BitBlt Lib "coredll.dll" (ByVal hDestDC As Long, ByVal x As Long, ByVal y As Long, ByVal nWidth As Long, ByVal nHeight As Long, ByVal hSrcDC As Long, ByVal xSrc As Long, ByVal ySrc As Long, ByVal dwRop As Long) As Long
+    Private searchtxt As String
+    Private _hasNoFixData As Integer
+    Private Lmtest As Integer
+    Private whatdonebefore As Integer
+    Private nwhat As Integer
+    Private nwhatpages As Integer
+    Private nwhatpage As Integer
+    Private nwhatperpage As Integer
+
+    Private gpstimet As String
+    Private autopanon As Integer
+
+
+    Private xpan As Single
+    Private ypan As Single
+    Private xpanlast As Single
+    Private ypanlast As Single
+    Private _minMapWidth As Single
+    Private latpos As Single
+    Private lonpos As Single
+    Private nampos As String
+
+    Private latfind As Single
+    Private lonfind As Single
+    Private namfind As String
+    Private wavfind As String
+    Private gfind As String
+    Private refmorefind As String
+    Private doingmore As Integer
+    Private gotmoreinfo As Integer
+
+    Private ghome As String
+    Private gpscomport As String
+    Private comport2 As String
+    Private comratet As String
+    Private comratet2 As String
+
+    Private mapbmp As String
+    Private maplat1 As Single
+    Private maplat2 As Single
+    Private maplon1 As Single
+    Private maplon2 As Single
+    Private _kmToDisplayUnits As Single
+    Private mapcpr As String
+    Private wawfile As String
+    Private mapcprt As String
+    Private bigplace As Single
+
+    Private _mapCount As Integer
+    Private mapn As Integer
+
+    Private automapsel As Integer
+    Private _yesNoAnswer As Integer
+    Private _yesNoText As String
+
+    Private nhomes As Integer
+
+    Private nexthomeg As String
+
+    Private gotnodes As Integer
+    Private nnodes As Long
+    Private nodeneargps As Long
+    Private lastnodesn As Long
+
+    Private _dfbCount As Integer
+
+    Private lmode As Integer
+    Private _expertYesCount As Integer
+
+    Private autopon As Integer
+    Private tautop As Single
+    Private tdautop As Single
+    Private tdtide As Single
+    Private ttide As Single
+    Private _maxSwingFactor As Single
+    Private latautop As Single
+    Private lonautop As Single
+    Private dautop As Single
+    Private dtautop As Single
+    Private bautop As Single
+    Private bwind As Single
+    Private vautop As Single
+    Private autoptide As Integer
+    Private dlattide As Single
+    Private dlontide As Single
+    Private aptack As Integer
+    Private taplast As Single
+    Private kwind As Single
+
+    Private nowp As Integer
+    Private Const maxnowp = 200
+    Private apdirect As Single
+
+    Private _gpsSeconds As Single
+
+    Private mapedges As Single
+    Private mapmargin As Single
+
+    Private _gpsFixCount As Integer
+    Private _gotGpsFixLast As Integer
+    Private badgps As Integer
+    Private latgps As Single
+    Private longps As Single
+    Private speed As Single
+    Private _ownHeading As Single
+    Private _lastGpsTime As Single
+
+    Private avspeed As Single
+    Private tavspeed As Single
+    Private tavspeedlast As Single
+    Private avspeedtotal As Single
+    Private navspeed As Single
+
+    Private _gpsTimerPrevious As Single
+    Private _gpsLatitude As Single
+    Private longpsp As Single
+    Private speedp As Single
+    Private _lastOwnHeading As Single
+    Private ownhdgrate As Single
+    Private speedrate As Single
+
+    Private lattgt As Single
+    Private lontgt As Single
+    Private speedtgt As Single
+    Private hdgtgt As Single
+
+    Private chaseon As Integer
+
+    Private latgpslast As Single
+    Private longpslast As Single
+    Private latgpslastgood As Single
+    Private longpslastgood As Single
+
+    Private _speedThreshold As Single
+    Private owng As String
+    Private tavlast As String
+
+    Private PointCount As Integer
+    Private lasten As String
+    Private lastxccc As Single
+    Private lastyccc As Single
+
+    Private _hpCount As Integer
+    Private maxnohp As Integer
+    Private hpin As Integer
+
+    Private tdroph As Single
+    Private tcopyright As Single
+    Private tkeyboard As Single
+    Private ttap As Single
+    Private texplore As Single
+    Private tdeson As Single
+
+    Private xmode As Integer
+    Private latx As Single
+    Private lonx As Single
+    Private _altHeading As Single
+    Private speedx As Single
+    Private startingup As Integer
+    Private tstartup As Single
+    Private hidecar As Integer
+    Private searching As Integer
+
+    Private maxnsounds As Integer
+    Private nsounds As Integer
+    Private phrase As String
+
+    Private ninq As Integer
+    Private qpin As Integer
+    Private qpout As Integer
+    Private usesoundq As Integer
+    Private talkwaw As Integer
+    Private talkvel As Integer
+    Private talktod As Integer
+    Private talketa As Integer
+    Private talkalt As Integer
+    Private talkgeo As Integer
+    Private t1waw As String
+    Private t1vel As String
+    Private t1tod As String
+    Private t1eta As String
+    Private t1alt As String
+    Private t1geo As String
+    Private t2waw As String
+    Private t2vel As String
+    Private t2tod As String
+    Private t2eta As String
+    Private t2alt As String
+    Private t2geo As String
+
+    Private noexperi As Integer
+    Private lastbutton As Integer
+    Private tranphrase As String
+
+    Private platform As Integer
+    ''' <summary>
+    ''' These platform kinds are variables, not constants, so each starts at 0; until they are given
+    ''' distinct values, platform compares equal to every one of them at once.
+    ''' </summary>
+    Private LANDVEHICLE As Integer
+    Private BOAT As Integer
+    Private AIRCRAFT As Integer
+    Private BALLOON As Integer
+    Private MAN As Integer
+    Private onmetric As Integer
+    Private onnautical As Integer
+    Private unitsym As String
+    Private unitsmkn As String
+    Private unitsymwav As String
+    Private unitsmknwav As String
+    Private unitswav As String
+    Private onspeak As Integer
+    Private abortspeak As Integer
+    Private gpssdialon As Integer
+
+    Private usecomma As Integer
+    Private timeta As String
+    Private timetil As String
+    ''' <summary>
+    ''' A Date field starts at Date.MinValue, not at the current time, so differences taken against
+    ''' it before assignment span the whole calendar range.
+    ''' </summary>
+    Private timefuture As Date
+    Private speedtext As String
+    Private showloading As Integer
+    Private pcload As Single
+    Private t1moni As Single
+    Private t2moni As Single
+    Private ttotidle As Single
+    Private ttotbusy As Single
+    Private tlagt As String
+    Private _gpsClock As Single
+    Private tpoweron As Single
+
+    Private tleft As String
+    Private tright As String
+    Private tahead As String
+    Private tbehind As String
+    Private tsaynear As Single
+    Private tshowsay As Single
+    Private tlastwaw As Single
+    Private tlastdest As Single
+    Private tsaydirmov As Single
+    Private tlasteta As Single
+    Private tgooutside As Single
+    Private t5secmon As Single
+    Private t3secmon As Single
+
+    Private latdest As Single
+    Private londest As Single
+    Private namdest As String
+    Private wavdest As String
+    Private gdest As String
+    Private destion As Integer
+    Private ndtaps As Integer
+    Private wasfind As Integer
+    Private helpinprogress As Integer
+    Private stophelp As Integer
+    Private wawinprogress As Integer
+    Private stopwaw As Integer
+    Private kmdest As Single
+    Private kmdestlast As Single
+    Private disbox As String
+    Private dirbox As String
+    Private disboxv As String
+    Private disboxu As String
+    Private disboxbig As String
+    Private disboxubig As String
+    Private destinatwav As String
+    Private ocdest As Integer
+    Private speedbox As String
+
+    Private recon As Integer
+    Private playon As Integer
+    Private recfile As String
+    Private playfile As String
+    ''' <summary>
+    ''' The reader keeps the replay file open; replacing or clearing this reference without closing
+    ''' it leaves the file handle open until garbage collection.
+    ''' </summary>
+    Private srplay As StreamReader
+    Private playspeed As Single
+    Private playloc As Single
+    Private lastplayspeed As Single
+    Private timer1off As Integer
+
+    Private warningtxt As Integer
+    Private nwarnings As Integer
+    Private tlastcam As Single
+    Private lastnamcam As String
+    Private nwarncam As Integer
+    ''' <summary>
+    ''' Public constants are visible to other classes and are copied into the calling code as
+    ''' literal values, so changing one affects every caller only once that code is rebuilt.
+    ''' </summary>
+    Public Const maxwarn = 16000
+
+
+    Private dialname1 As String
+    Private dialatdt1 As String
+    Private dialname2 As String
+    Private dialatdt2 As String
+    Private dialname As String
+    Private dialatdt As String
+    Private gotconnect As Integer
+
+    Private nref As Integer
+    Private geo As String
+    Private lgeo As String
+    Private lgref As String
+
+    Public Const maxncc = 200
+    Private ncc As Integer
+    Private cc() As String
+
+    Private road As String
+    Private roadwav As String
+    Private lastroad As String
+    Private roadcode As String
+    Private roadname As String
+    Private code As String
+
+    Private language As Integer
+    Private lastlanguage As Integer
+    Private syntax As Integer
+    ''' <summary>
+    ''' Same for the language codes: all four start at 0, so until they are assigned, language
+    ''' matches English, Japanese, German and Portuguese alike.
+    ''' </summary>
+    Private English As Integer
+    Private Japanese As Integer
+    Private German As Integer
+    Private Portuguese As Integer
+    Private lanpath As String
+    Private _utmFormat As Integer
+
+    Private thismapstyle As String
+    Private firstvec As Integer
+    Private donear As Integer
+    Private noroads As Integer
+
+    Private usenvec As Integer
+
+    Private curpossize As Integer
+
+    Private ningpssfind As Integer
+    Private iconfind As String
+
+    Private selcat As String
+    Private selfile As String
+    Private catnamsel As String
+    Private selwave As String
+    ''' <summary>
+    ''' _gtxCount is a Long while MAXGTX is an Integer constant; a comparison widens the constant to
+    ''' Long, so mixing the two raises no overflow.
+    ''' </summary>
+    Private _gtxCount As Long
+    Private Const MAXGTX = 30000
+
+    Private lastselfile As String
+    Private nfound As Integer
+
+    Private linemyp As Integer
+    Private gotrgdfile As Integer
+    Private rgdfile As String
+    Private rgifile As String
+    Private rthrgi As Single
+    Private htrgi As Single
+    Private tpredrgi As Single
+    Private dlatrgig As Single
+    Private rgdon As Integer
+    Private routeon As Integer
+    Private nodesn As Integer
+    Private _rgiCount As Long
+    Private Const _maxRgiCount = 2000
+    Private trgi As Single
+    Private bindone As Integer
+#End Region
+
+End Class

@@ -162,7 +162,7 @@ Partial Public Class GpsForm
 
             tlin = " "
             tcogledp = " "
-            CalculateSpeedText(tlin, tcogledp)
+            calspdtxt(tlin, tcogledp)
 
             caldisdirdes()
 

@@ -547,6 +547,64 @@ Partial Public Class GpsForm
         End If
     End Sub
 
+    Sub readrgifile()
+        ' Names the RGI file of the destination (refmorefind, else namdest) and loads it at once.
+        ' With no destination or no file, _rgiCount stays 0.
+        On Error Resume Next
+        gotrgdfile = 0
+        rgifile = ""
+        If destion <> 0 Then Call NameToRgiFile(namdest, rgifile)
+        _lastRgiFile = Nothing
+        Call loadrgi()
+    End Sub
+
+    Sub loadrgi()
+        ' Reloads only when rgifile differs from the file loaded. An .RGI holds one sign a line:
+        ' position,heading,tolerance,metres,wav,sign,text. Its .RGD (an Int32 count, then Int32
+        ' entries) fills nextnode, the route along the nodes file.
+        Dim sr As System.IO.StreamReader
+        Dim br As System.IO.BinaryReader
+        Dim t As String, f As String
+        Dim r As Integer, j As Integer, n As Integer
+        If rgifile = _lastRgiFile Then Exit Sub
+        _lastRgiFile = rgifile
+        _rgiCount = 0
+        If Len(rgifile) = 0 Then Exit Sub
+        On Error GoTo 10
+        rgdfile = Mid(rgifile, 1, Len(rgifile) - 1) & "D"
+        If System.IO.File.Exists(_dataPath & rgdfile) Then
+            gotrgdfile = 1
+            br = New System.IO.BinaryReader(System.IO.File.OpenRead(_dataPath & rgdfile))
+            n = br.ReadInt32
+            For j = 1 To n
+                nextnode(j) = br.ReadInt32
+            Next
+            br.Close()
+        End If
+        If UCase(Mid(rgifile, Len(rgifile) - 3)) <> ".RGI" Then Exit Sub
+        sr = System.IO.File.OpenText(_dataPath & rgifile)
+        Do While sr.Peek >= 0 And _rgiCount < _maxRgiCount
+            t = sr.ReadLine
+            r = 1
+            getstr(t, r, f)
+            If Len(f) > 0 Then
+                _rgiCount = _rgiCount + 1
+                grgi(_rgiCount) = f
+                Call g2latlon(f, latrgi(_rgiCount), lonrgi(_rgiCount))
+                getstr(t, r, f) : _rgiHeadings(_rgiCount) = Val(f)
+                getstr(t, r, f) : hthrgi(_rgiCount) = htrgi
+                If Len(f) > 0 Then hthrgi(_rgiCount) = Val(f)
+                getstr(t, r, f) : _rgiDistances(_rgiCount) = rthrgi
+                If Len(f) > 0 Then _rgiDistances(_rgiCount) = Val(f)
+                getstr(t, r, f) : _rgiWavFiles(_rgiCount) = f
+                getstr(t, r, f) : bmprgi(_rgiCount) = f
+                _rgiTexts(_rgiCount) = Mid(t, r)
+            End If
+        Loop
+10:
+        If Not sr Is Nothing Then sr.Close()
+    End Sub
+
     Sub readnodes(ByVal n As Integer)
         Dim r As String
         Dim j As Long

@@ -648,7 +648,7 @@ Partial Public Class GpsForm
         Exit Sub
     End Sub
     ''' <summary>
-    ''' This returns the folder of the running assembly with a trailing backslash, so a file name
+    ''' This returns the folder of the running assembly with a trailing separator, so a file name
     ''' can be appended directly.
     ''' </summary>
     Function thisdir()
@@ -656,9 +656,9 @@ Partial Public Class GpsForm
         Dim inifile As String
         Dim base As String
         Dim xpath As String
-        inifile = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
+        inifile = System.Reflection.Assembly.GetExecutingAssembly().Location
         base = Path.GetDirectoryName(inifile)
-        xpath = base & "\"
+        xpath = base & Path.DirectorySeparatorChar
         thisdir = xpath
         Exit Function
     End Function

@@ -57,7 +57,7 @@ Partial Public Class GpsForm
         t = Mid$(t, 3, Len(t) - 2)
         For i = 1 To Len(t)
             a = Mid$(t, i, 1)
-            Mid$(t, i, 1) = Chr$(Asc(a) - n)
+            Mid$(t, i, 1) = Chr(Asc(a) - n)
         Next
 1:
     End Sub
@@ -428,7 +428,7 @@ Partial Public Class GpsForm
         System.Threading.Thread.Sleep(1000) 'Wait 1 second
         ' The "+++" escape and the ATH0 command hang up a modem that ignores DTR. WriteLine also
         ' appends the port's NewLine after the carriage return.
-        comm2.WriteLine("+++ATH0" & Chr$(13))            'Software Hang up Modem
+        comm2.WriteLine("+++ATH0" & Chr(13))            'Software Hang up Modem
         System.Threading.Thread.Sleep(1000) 'Wait 1 second
     End Sub
     '---------------------------------------------------------------

@@ -408,13 +408,13 @@ Partial Public Class GpsForm
 	End Sub
 
 
-	Private Sub butz_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles butz.Click
+	Private Sub butz_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomButton.Click
 		On Error Resume Next
 		buttonfeedback(2)
 		zoomout()
 	End Sub
 
-	Private Sub butx_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles butx.Click
+	Private Sub butx_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CancelButton.Click
 		On Error Resume Next
 		buttonfeedback(2)
 		zoomin1()

@@ -75,18 +75,18 @@ Partial Public Class GpsForm
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.Black, 3)
             gr.DrawLine(mypen2, xd1, yd1 - size - 1, xd1, yd1 + 1)
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.Black, 4)
-            gr.DrawLine(mypen2, xd1, yd1 - size, xd1 + (size / 3.0#), yd1 - size)
-            gr.DrawLine(mypen2, xd1, yd1 - size + 2, xd1 + (size / 3.0#) + 2, yd1 - size)
-            gr.DrawLine(mypen2, xd1, yd1 - size + 4, xd1 + (size / 3.0#), yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size, xd1 + (size / 3.0!), yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size + 2, xd1 + (size / 3.0!) + 2, yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size + 4, xd1 + (size / 3.0!), yd1 - size)
 
             ' The green strokes repeat the black ones with narrower pens, so the black is left as
             ' an outline.
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.LightGreen, 1)
             gr.DrawLine(mypen2, xd1, yd1 - size, xd1, yd1)
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.LightGreen, 2)
-            gr.DrawLine(mypen2, xd1, yd1 - size, xd1 + (size / 3.0#), yd1 - size)
-            gr.DrawLine(mypen2, xd1, yd1 - size + 2, xd1 + (size / 3.0#) + 1, yd1 - size)
-            gr.DrawLine(mypen2, xd1, yd1 - size + 4, xd1 + (size / 3.0#), yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size, xd1 + (size / 3.0!), yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size + 2, xd1 + (size / 3.0!) + 1, yd1 - size)
+            gr.DrawLine(mypen2, xd1, yd1 - size + 4, xd1 + (size / 3.0!), yd1 - size)
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("golf", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -100,9 +100,9 @@ Partial Public Class GpsForm
             Dim mypen2 As New System.Drawing.Pen(System.Drawing.Color.Black, Int(size / 2) + 2)
             ' The black bar is two pixels wider and one pixel longer at each end than the white
             ' bar drawn over it, giving a frame; size 16 gives widths 10 and 8.
-            gr.DrawLine(mypen2, xd1 - (size / 4.0#) - 1, yd1, xd1 + (size / 4.0#) + 1, yd1)
+            gr.DrawLine(mypen2, xd1 - (size / 4.0!) - 1, yd1, xd1 + (size / 4.0!) + 1, yd1)
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.White, Int(size / 2))
-            gr.DrawLine(mypen2, xd1 - (size / 4.0#), yd1, xd1 + (size / 4.0#), yd1)
+            gr.DrawLine(mypen2, xd1 - (size / 4.0!), yd1, xd1 + (size / 4.0!), yd1)
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("school", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -124,8 +124,8 @@ Partial Public Class GpsForm
                     ' The middle cross is raised by size / 6 above the outer two, which sit at
                     ' size / 3 either side.
                     If i3 = 0 Then i4 = yd1 - (size / 6.0#) Else i4 = yd1
-                    gr.DrawLine(mypen, xd1 + i3 * size / 3, i4 + (1 - i2), xd1 + i3 * size / 3, i4 - size * 3 / 4 - (1 - i2))
-                    gr.DrawLine(mypen, xd1 + i3 * size / 3 - size / 4 - (1 - i2), i4 - size / 2, xd1 + i3 * size / 3 + size / 4 + (1 - i2), i4 - size / 2)
+                    gr.DrawLine(mypen, xd1 + i3 * size / 3.0!, i4 + (1 - i2), xd1 + i3 * size / 3.0!, i4 - size * 3 / 4.0! - (1 - i2))
+                    gr.DrawLine(mypen, xd1 + i3 * size / 3.0! - size / 4.0! - (1 - i2), i4 - size / 2.0!, xd1 + i3 * size / 3.0! + size / 4.0! + (1 - i2), i4 - size / 2.0!)
                 Next
                 col1 = System.Drawing.Color.White
             Next
@@ -141,9 +141,9 @@ Partial Public Class GpsForm
             Dim s As System.Drawing.SolidBrush
 
             Dim mypen2 As New System.Drawing.Pen(System.Drawing.Color.Black, Int(size / 2) + 1)
-            gr.DrawLine(mypen2, xd1 - (size / 4.0#) - 1, yd1, xd1 + (size / 4.0#) + 1, yd1)
+            gr.DrawLine(mypen2, xd1 - (size / 4.0!) - 1, yd1, xd1 + (size / 4.0!) + 1, yd1)
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.Green, Int(size / 2))
-            gr.DrawLine(mypen2, xd1 - size / 4.0#, yd1, xd1 + (size / 4.0#), yd1)
+            gr.DrawLine(mypen2, xd1 - size / 4.0!, yd1, xd1 + (size / 4.0!), yd1)
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("park/forest", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -156,10 +156,10 @@ Partial Public Class GpsForm
 
             Dim mypen As New System.Drawing.Pen(System.Drawing.Color.Black, 5)
             gr.DrawLine(mypen, xd1, yd1 - size - 1, xd1, yd1 + 1)
-            gr.DrawLine(mypen, xd1 - (size / 8.0#) - 1, yd1, xd1 + (size / 8.0#) + 1, yd1)
+            gr.DrawLine(mypen, xd1 - (size / 8.0!) - 1, yd1, xd1 + (size / 8.0!) + 1, yd1)
             mypen = New System.Drawing.Pen(System.Drawing.Color.White, 3)
             gr.DrawLine(mypen, xd1, yd1 - size, xd1, yd1)
-            gr.DrawLine(mypen, xd1 - (size / 8.0#), yd1, xd1 + (size / 8.0#), yd1)
+            gr.DrawLine(mypen, xd1 - (size / 8.0!), yd1, xd1 + (size / 8.0!), yd1)
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("tower", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -176,16 +176,16 @@ Partial Public Class GpsForm
             Dim s As System.Drawing.SolidBrush
 
             Dim mypen As New System.Drawing.Pen(System.Drawing.Color.Black, i)
-            gr.DrawLine(mypen, xd1 - (size * 0.35) - 2, yd1, xd1 + (size * 0.35) + 2, yd1)
+            gr.DrawLine(mypen, xd1 - (size * 0.35!) - 2, yd1, xd1 + (size * 0.35!) + 2, yd1)
             i = size * 0.7
             mypen = New System.Drawing.Pen(System.Drawing.Color.White, i)
-            gr.DrawLine(mypen, xd1 - size * 0.35, yd1, xd1 + (size * 0.35), yd1)
+            gr.DrawLine(mypen, xd1 - size * 0.35!, yd1, xd1 + (size * 0.35!), yd1)
             i = 2
             i2 = size / 4.0#
             mypen = New System.Drawing.Pen(System.Drawing.Color.Red, i)
-            gr.DrawLine(mypen, xd1 - (i2 / 2), yd1, xd1 + (i2 / 2), yd1)
-            gr.DrawLine(mypen, xd1 - (i2 / 2), yd1 - (i2), xd1 - (i2 / 2), yd1 + (i2))
-            gr.DrawLine(mypen, xd1 + (i2 / 2), yd1 - (i2), xd1 + (i2 / 2), yd1 + (i2))
+            gr.DrawLine(mypen, xd1 - (i2 / 2.0!), yd1, xd1 + (i2 / 2.0!), yd1)
+            gr.DrawLine(mypen, xd1 - (i2 / 2.0!), yd1 - (i2), xd1 - (i2 / 2.0!), yd1 + (i2))
+            gr.DrawLine(mypen, xd1 + (i2 / 2.0!), yd1 - (i2), xd1 + (i2 / 2.0!), yd1 + (i2))
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("hospital", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -199,17 +199,17 @@ Partial Public Class GpsForm
             ' The cyan pen is two pixels narrower than the black one drawn first, leaving a black
             ' edge.
             Dim mypen2 As New System.Drawing.Pen(System.Drawing.Color.Black, Int(size / 8) + 2)
-            gr.DrawLine(mypen2, xd1, yd1, xd1, yd1 - (size * 0.7))
-            gr.DrawLine(mypen2, xd1, yd1, xd1 - size / 4.0#, yd1 + (size / 4.0#))
-            gr.DrawLine(mypen2, xd1, yd1, xd1 + (size / 4.0#), yd1 + (size / 4.0#))
-            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0#, xd1 - (size / 2.0#), yd1)
-            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0#, xd1 + (size / 2.0#), yd1)
+            gr.DrawLine(mypen2, xd1, yd1, xd1, yd1 - (size * 0.7!))
+            gr.DrawLine(mypen2, xd1, yd1, xd1 - size / 4.0!, yd1 + (size / 4.0!))
+            gr.DrawLine(mypen2, xd1, yd1, xd1 + (size / 4.0!), yd1 + (size / 4.0!))
+            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0!, xd1 - (size / 2.0!), yd1)
+            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0!, xd1 + (size / 2.0!), yd1)
             mypen2 = New System.Drawing.Pen(System.Drawing.Color.Cyan, Int(size / 8.0#))
-            gr.DrawLine(mypen2, xd1, yd1, xd1, yd1 - (size * 0.7))
-            gr.DrawLine(mypen2, xd1, yd1, xd1 - (size / 4.0#), yd1 + (size / 4.0#))
-            gr.DrawLine(mypen2, xd1, yd1, xd1 + (size / 4.0#), yd1 + (size / 4.0#))
-            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0#, xd1 - (size / 2.0#), yd1)
-            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0#, xd1 + (size / 2.0#), yd1)
+            gr.DrawLine(mypen2, xd1, yd1, xd1, yd1 - (size * 0.7!))
+            gr.DrawLine(mypen2, xd1, yd1, xd1 - (size / 4.0!), yd1 + (size / 4.0!))
+            gr.DrawLine(mypen2, xd1, yd1, xd1 + (size / 4.0!), yd1 + (size / 4.0!))
+            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0!, xd1 - (size / 2.0!), yd1)
+            gr.DrawLine(mypen2, xd1, yd1 - size / 2.0!, xd1 + (size / 2.0!), yd1)
             myfont = New System.Drawing.Font("Arial", 9 / _vgaFactor, System.Drawing.FontStyle.Bold)
             s = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
             If size > 12 Then gr.DrawString("airfield", myfont, s, xd1 + (size * 0.5), yd1 - 8)
@@ -224,8 +224,8 @@ Partial Public Class GpsForm
             For i = 0 To 1
                 i2 = 2 + ((1 - i) * 2)
                 Dim mypen As New System.Drawing.Pen(col1, i2)
-                gr.DrawLine(mypen, xd1, yd1 + (1 - i), xd1, yd1 - (size * 3 / 2) - (1 - i))
-                gr.DrawLine(mypen, xd1 - (size / 2.0#) - (1 - i), yd1 - size, xd1 + (size / 2.0#) + (1 - i), yd1 - size)
+                gr.DrawLine(mypen, xd1, yd1 + (1 - i), xd1, yd1 - (size * 3 / 2.0!) - (1 - i))
+                gr.DrawLine(mypen, xd1 - (size / 2.0!) - (1 - i), yd1 - size, xd1 + (size / 2.0!) + (1 - i), yd1 - size)
                 i2 = size * 0.3 + (1 - i)
                 mypen = New System.Drawing.Pen(col1, i2)
                 i3 = i2 - 1
@@ -239,9 +239,9 @@ Partial Public Class GpsForm
         ' The default symbol for unlisted codes is a black bar with a green bar one pixel narrower
         ' drawn over it.
         Dim mypen3 As New System.Drawing.Pen(System.Drawing.Color.Black, Int(size / 4.0#) + 1)
-        gr.DrawLine(mypen3, xd1 - (size / 4.0#) - 1, yd1, xd1 + (size / 4.0#) + 1, yd1)
+        gr.DrawLine(mypen3, xd1 - (size / 4.0!) - 1, yd1, xd1 + (size / 4.0!) + 1, yd1)
         mypen3 = New System.Drawing.Pen(System.Drawing.Color.LightGreen, Int(size / 4.0#))
-        gr.DrawLine(mypen3, xd1 - (size / 4.0#), yd1, xd1 + (size / 4.0#), yd1)
+        gr.DrawLine(mypen3, xd1 - (size / 4.0!), yd1, xd1 + (size / 4.0!), yd1)
     End Sub
 
     Sub doline(ByVal pen As System.Drawing.Pen, ByVal xd1 As Single, ByVal yd1 As Single, ByVal xd2 As Single, ByVal yd2 As Single, ByVal shapecodeval As Integer)

@@ -890,7 +890,7 @@ Partial Public Class GpsForm
 
     End Sub
 
-    Private Sub uscmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uscmd.Click
+    Private Sub uscmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsButton.Click
         On Error Resume Next
 
         buttonfeedback(0)
@@ -943,7 +943,7 @@ Partial Public Class GpsForm
 
     End Sub
 
-    Private Sub regcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles regcmd.Click
+    Private Sub regcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterButton.Click
         buttonfeedback(0)
 
         If noexperi > 0 Then

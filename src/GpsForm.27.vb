@@ -35,7 +35,7 @@ Partial Public Class GpsForm
 
         displayit("reading " + catnamsel + " ...")
 
-        sfile = File.OpenText(pth + selfile)
+        sfile = File.OpenText(_dataPath + selfile)
         ' The file begins with two header lines; the data records start on the third line.
         mys = sfile.ReadLine()
         mys = sfile.ReadLine() ' second time to read header
@@ -171,7 +171,7 @@ nextline:
 
         ' read in GB, NY or UM background bitmap
         Dim mapbitNM As System.Drawing.Bitmap
-        mapbitNM = New System.Drawing.Bitmap(pth + mapbmp)
+        mapbitNM = New System.Drawing.Bitmap(_dataPath + mapbmp)
         mapbit = mapbitNM
 
         MapPicture.Image = mapbit
@@ -194,7 +194,7 @@ nextline:
 
 
 
-    Private Sub BMAPGPS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BMAPGPS.Click
+    Private Sub BMAPGPS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapGpsButton.Click
         On Error Resume Next
         ' show the map
         buttonfeedback(6)
@@ -207,7 +207,7 @@ nextline:
         If dheight > dwidth Then zoomin()
     End Sub
 
-    Private Sub BMAPGPSD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BMAPGPSD.Click
+    Private Sub BMAPGPSD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MapGpsDesButton.Click
         On Error Resume Next
         ' show the map
         buttonfeedback(5)
@@ -249,7 +249,7 @@ nextline:
         showorhide()
     End Sub
 
-    Private Sub bdelmyp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bdelmyp.Click
+    Private Sub bdelmyp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeleteMyPlacePicture.Click
         On Error Resume Next
         ' find the currently selected place in our gpss.gtx file and delete it
         Dim mys, nslash, gtxsrc As String
@@ -300,15 +300,15 @@ nextline:
         ' No more than mpdim (10000) lines are copied; a longer file stops the delete with an
         ' error.
         mpdim = 10000
-        nslash = pth + "GPSS.GTX"
+        nslash = _dataPath + "GPSS.GTX"
 
-        gtxsrc = pth + "TMP.GTX"
+        gtxsrc = _dataPath + "TMP.GTX"
 
         ' A missing file is created with two header lines and the terminator, so the copy below
         ' has the layout it expects.
-        If File.Exists(pth + "GPSS.GTX") = False Then
+        If File.Exists(_dataPath + "GPSS.GTX") = False Then
             Dim wtr As StreamWriter
-            wtr = File.AppendText(pth + "GPSS.GTX")
+            wtr = File.AppendText(_dataPath + "GPSS.GTX")
             wtr.WriteLine("GPSS.GTX Myplaces for use by GPSS or GPSSppc")
             wtr.WriteLine("(c) Sample Maker www.mapsoftware.example")
             wtr.WriteLine("END,END,END,END,END")
@@ -316,13 +316,13 @@ nextline:
         End If
 
         ' delete TMP.GTX if present
-        File.Delete(pth + "TMP.GTX")
+        File.Delete(_dataPath + "TMP.GTX")
         ' The delete takes two passes. GPSS.GTX is copied to TMP.GTX first and is only deleted
         ' once that copy has finished, so an early Exit Sub in this pass leaves GPSS.GTX
         ' unchanged.
-        sr1 = File.OpenText(pth + "GPSS.GTX")
+        sr1 = File.OpenText(_dataPath + "GPSS.GTX")
         ' create blank TMP.GTX
-        sr2 = File.AppendText(pth + "TMP.GTX")
+        sr2 = File.AppendText(_dataPath + "TMP.GTX")
         linectr = 0
         While Not sr1.EndOfStream
             mys = sr1.ReadLine()
@@ -350,11 +350,11 @@ nextline:
         sr2.WriteLine("END,END,END,END,END")
         sr2.Close()
         ' delete the old GPSS.GTX
-        File.Delete(pth + "GPSS.GTX")
+        File.Delete(_dataPath + "GPSS.GTX")
         ' create new blank GPSS.GTX
         ' read from TMP.GTX this time
-        srp = File.OpenText(pth + "TMP.GTX")
-        srp2 = File.AppendText(pth + "GPSS.GTX")
+        srp = File.OpenText(_dataPath + "TMP.GTX")
+        srp2 = File.AppendText(_dataPath + "GPSS.GTX")
         ' original, intending to stop at blank, found line zero is a blank
         linectr = -2
         While Not srp.EndOfStream
@@ -450,7 +450,7 @@ nextline:
 
         recftxt.BackColor = Color.White
 
-        Dim aa As New System.Drawing.Bitmap(pth + "BRECORDI.BMP")
+        Dim aa As New System.Drawing.Bitmap(_dataPath + "BRECORDI.BMP")
         brecordi.Image = aa
 
 
@@ -468,7 +468,7 @@ nextline:
     End Sub
 
 
-    Private Sub gpsfindcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles gpsfindcmd.Click
+    Private Sub gpsfindcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GpsFindCommand.Click
         On Error Resume Next
         If noexperi > 0 Then
             donoexperi()
@@ -505,7 +505,7 @@ nextline:
             doingmore = 0
             Exit Sub
         End If
-        ' A ref ending in "#" shows text info. Otherwise <ref>.WAV under pth is played if it
+        ' A ref ending in "#" shows text info. Otherwise <ref>.WAV under _dataPath is played if it
         ' exists, and MORENOTA.WAV if not.
         If Mid(refmorefind, Len(refmorefind), 1) = "#" Then
             displaymoreinfo()
@@ -517,7 +517,7 @@ nextline:
             Exit Sub
         End If
         filename = refmorefind + ".WAV"
-        If File.Exists(pth + filename) Then
+        If File.Exists(_dataPath + filename) Then
             playwav(filename)
             Exit Sub
         End If
@@ -655,7 +655,7 @@ nextline:
         showtalkmenu()
     End Sub
 
-    Private Sub btalkwaw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btalkwaw.Click
+    Private Sub btalkwaw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TalkWawButton.Click
         On Error Resume Next
         ' 1 - x flips the flag only while it holds 0 or 1.
         talkwaw = 1 - talkwaw
@@ -687,7 +687,7 @@ nextline:
         showtalkmenu()
     End Sub
 
-    Private Sub btalkgeo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btalkgeo.Click
+    Private Sub btalkgeo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TalkGeoButton.Click
         On Error Resume Next
         talkgeo = 1 - talkgeo
         showtalkmenu()
@@ -712,7 +712,7 @@ nextline:
         talkalt = 0
         talkgeo = 0
 
-        Dim aa As New System.Drawing.Bitmap(pth & "BOKSPEAK.BMP")
+        Dim aa As New System.Drawing.Bitmap(_dataPath & "BOKSPEAK.BMP")
 
 
         QuitButton.Image = aa
@@ -761,7 +761,7 @@ nextline:
         Dim myn As String
 
 
-        opennmefile.InitialDirectory = "\" + pth + "\"
+        opennmefile.InitialDirectory = "\" + _dataPath + "\"
         mys = " recorded GPS data"
         translate(mys, myn)
         opennmefile.Filter = "NME" + myn + "|*.nme"
@@ -774,14 +774,14 @@ nextline:
                 Exit For
             End If
         Next
-        ' Only .NME files whose full path contains pth are accepted, case ignored. myn holds the
+        ' Only .NME files whose full path contains _dataPath are accepted, case ignored. myn holds the
         ' part after the last backslash.
         If InStr(UCase(myn), ".NME") > 0 Then
-            If InStr(UCase(mys), UCase(pth)) > 0 Then
+            If InStr(UCase(mys), UCase(_dataPath)) > 0 Then
                 recftxt.Text = myn
             Else
                 mys = "Sorry - due to a limitation in the Microsoft Compact Framework,"
-                mys = mys + " you may only select NME files from " + pth
+                mys = mys + " you may only select NME files from " + _dataPath
                 translate(mys, myn)
                 MsgBox(myn, MsgBoxStyle.OkOnly)
             End If
@@ -886,7 +886,7 @@ nextline:
                 playon = 0
                 Timer1.Interval = 500
                 lastwhen = 0
-                Dim aa2 As New System.Drawing.Bitmap(pth + "BRECISON.BMP")
+                Dim aa2 As New System.Drawing.Bitmap(_dataPath + "BRECISON.BMP")
                 brecordi.Image = aa2
 
                 sayanddisp("I am recording GPS data to " + recfile, "OK.WAV")
@@ -959,9 +959,9 @@ nextline:
                     ' skipped, the second gives nowp, nowp more lines are skipped, and the value
                     ' is the second of the next two lines.
                     dltwp = 360.0
-                    If File.Exists(pth + "AUTOP.TXT") Then
+                    If File.Exists(_dataPath + "AUTOP.TXT") Then
                         Dim sr As StreamReader
-                        sr = File.OpenText(pth + "AUTOP.TXT")
+                        sr = File.OpenText(_dataPath + "AUTOP.TXT")
                         'rubbish line
                         ss = sr.ReadLine()
                         ' line number of waypoint
@@ -1109,7 +1109,7 @@ nextline:
             Else
                 ApplyButton.BackColor = Color.LightGray
                 sayanddisp("Autopilot is OFF", "AUTOPOFF.WAV")
-                File.Delete(pth + "AUTOPDAT.TXT")
+                File.Delete(_dataPath + "AUTOPDAT.TXT")
             End If
             endphrase()
 

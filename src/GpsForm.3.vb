@@ -241,8 +241,6 @@ Partial Public Class GpsForm
         '
         Me.comm1.BaudRate = 4800
         Me.comm1.DtrEnable = True
-        Me.comm1.ParityReplace = CType(0, Byte)
-        Me.comm1.ReceivedBytesThreshold = 50
         '
         'dialbut
         '
@@ -397,7 +395,6 @@ Partial Public Class GpsForm
         '
         Me.comm2.DtrEnable = True
         Me.comm2.PortName = "COM2"
-        Me.comm2.ReceivedBytesThreshold = 50
         Me.comm2.RtsEnable = True
         '
         'CarPicture

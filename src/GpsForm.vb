@@ -619,6 +619,22 @@ Partial Public Class GpsForm
     Private Const _maxRgiCount = 2000
     Private trgi As Single
     Private bindone As Integer
+    Private _lastRgiFile As String
+    Private lastwhen As Single
+    Private _hitIndex As Integer
+    Private _interpolation As Single
+    Private _jumpCount As Integer
+    Private _frameIndex As Integer
+    Private _bumpLevel As Single
+    Private _lastLabel As String = ""
+    Private _distanceDelta As Single
+    Private _altitudeOffset As Single
+    Private _cornerRadius As Single
+    Private _clipRatio As Single
+    Private _clipPadding As Single
+    Private _captionText As String
+    Private _bearingOffset As Single
+    Private _angleDelta As Single
 #End Region
 
 End Class

@@ -403,6 +403,7 @@ Partial Public Class GpsForm
         Dim bitmap1 As New Bitmap(Me.ClientRectangle.Width, Me.ClientRectangle.Height)
         Dim g2 As Graphics = Graphics.FromImage(bitmap1)
         e = graph.GetHdc : g = g2.GetHdc
+        graph.ReleaseHdc(e) : g2.ReleaseHdc(g)
     End Sub
     Sub buttonfeedback(ByVal n)
         On Error Resume Next

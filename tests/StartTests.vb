@@ -1,0 +1,43 @@
+Imports System.IO
+Imports Xunit
+
+' J01, J02: start-up from the data folder, and the screens that bmenu steps through.
+Public Class StartTests
+    <Fact>
+    Public Sub StartReadsTheDataFolderBesideTheExe()
+        ResetData()
+        Dim f = StartForm()
+        Assert.Equal(ExeDir & Path.DirectorySeparatorChar, GetF(f, "_dataPath"))
+        Assert.Equal("GPSSppc v14 21Nov11", f.Text)
+        Assert.Equal("UNREGISTERED", Text(f, "regtext"))
+        Assert.Equal(1, GetF(f, "unreg"))
+        ' GPSS.CFG: destination, its name and the home position.
+        Assert.Equal("Sampleton", GetF(f, "namdest"))
+        Assert.Equal(51.26F, CSng(GetF(f, "latdest")), 3)
+        Assert.Equal(-1.26F, CSng(GetF(f, "londest")), 3)
+        Assert.Equal("51.240000 -1.300000", GetF(f, "ghome"))
+        ' The built-in world map and the map from SUMAP.DES, chosen for "SU 50000 50000".
+        Assert.Equal(2, GetF(f, "_mapCount"))
+        Assert.Equal("Example area", GetF(f, "mapname")(2))
+        Assert.Equal(2, GetF(f, "mapn"))
+        Assert.Equal(14, GetF(f, "dmode"))
+        Assert.Contains("Example House - home of the navigation software", Said)
+        Assert.NotNull(CType(GetF(f, "MapPicture"), Windows.Forms.PictureBox).Image)
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub MenuButtonStepsThroughTheScreens()
+        ResetData()
+        Dim f = StartForm()
+        AnswerNext(f, True)
+        Dim seen As New List(Of Integer)
+        For i = 1 To 6
+            Click(f, "bmenu")
+            seen.Add(GetF(f, "dmode"))
+        Next
+        Assert.Equal({1, 5, 7, 9, 0, 14}, seen.ToArray())
+        Assert.True(CType(GetF(f, "ZoomButton"), Windows.Forms.Control).Visible)
+        f.Dispose()
+    End Sub
+End Class

@@ -6,8 +6,7 @@ Partial Public Class GpsForm
 
         ' Until the display size is known, the form is forced to the default size.
         If gotdispsize = 0 Then
-            Me.Width = dwidth
-            Me.Height = dheight
+            Me.ClientSize = New Size(dwidth, dheight)
         End If
 
         Dim a As Single = dheight - bsize

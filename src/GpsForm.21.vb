@@ -726,6 +726,9 @@ Partial Public Class GpsForm
         YesButton.BringToFront()
         NoButton.BringToFront()
         Me.Refresh()
+        ' The button that asked still holds the mouse capture under Mono; freeing it lets the
+        ' tap reach YES or NO.
+        For Each c As Control In Controls : c.Capture = False : Next
         Do
             If _yesNoAnswer >= 0 Then GoTo 1
             Application.DoEvents()

@@ -369,8 +369,8 @@ Partial Public Class GpsForm
 
     Public Sub getdwidth()
         On Error Resume Next
-        dwidth = Me.Width
-        dheight = Me.Height
+        dwidth = Me.ClientSize.Width
+        dheight = Me.ClientSize.Height
         If File.Exists(_dataPath & "DISPSIZE.TXT") Then
             gotdispsize = 1
             Dim dfil As StreamReader = File.OpenText(_dataPath & "DISPSIZE.TXT")

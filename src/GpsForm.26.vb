@@ -135,7 +135,7 @@ Partial Public Class GpsForm
                 ' reported as an error in the file.
                 If firsthelp > maxhelp Then
                     sayerror("Error in file PPCHELP.TXT ?")
-                    Exit Sub
+                    Exit Do
                 End If
 
                 n = InStr(tline, "END,END")
@@ -767,7 +767,6 @@ Partial Public Class GpsForm
 
         'do metric, miles, nautical miles.
 
-        drawinstru()
         ' Each press cycles miles, then km, then nautical miles, then back to miles.
         If onmetric = 0 And onnautical = 0 Then
             onmetric = 1
@@ -834,7 +833,8 @@ Partial Public Class GpsForm
         End If
 
         disboxubig = unitsmkn
-
+        ' The distance is worked out again in the new unit before the dial is drawn.
+        caldisdirdes() : drawinstru()
 
     End Sub
     Private Sub butlang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butlang.Click

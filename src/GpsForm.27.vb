@@ -701,8 +701,6 @@ nextline:
         onnautical = 0
 
         language = 0
-        savecfg()
-        savecom()
 
         onspeak = 1
         talkwaw = 1
@@ -711,6 +709,8 @@ nextline:
         talketa = 1
         talkalt = 0
         talkgeo = 0
+        savecfg()
+        savecom()
 
         Dim aa As New System.Drawing.Bitmap(_dataPath & "BOKSPEAK.BMP")
 

@@ -135,7 +135,7 @@ skip1:
             ' path is used.
             If l = language Then
                 l1a = 1
-                lanpath = Mid(tline, t2 + 1, Len(tline) - t2)
+                lanpath = Path.Combine(_dataPath, Mid(tline, t2 + 1, Len(tline) - t2))
             End If
         Loop
         ' An unknown language number falls back to English and the data folder.

@@ -460,8 +460,8 @@ Partial Public Class GpsForm
                             wordend = 0
                             ' A match counts as a whole word if it starts the text or follows a
                             ' space, and ends before a space or leaves at most one character.
-                            ' "north" at 4 in "go north." qualifies, since 4 + 5 >= 9 - 1.
-                            If po + Len(t_fr) >= Len(blaa) - 1 Then
+                            ' "north" at 4 in "go north." qualifies, since 4 + 5 >= 9.
+                            If po + Len(t_fr) >= Len(blaa) Then
                                 wordend = 1
                             ElseIf Mid(blaa, po + Len(t_fr), 1) = " " Then
                                 wordend = 1

@@ -26,7 +26,6 @@ Partial Public Class GpsForm
             yg = yg + lastyccc
             GoTo 3
         End If
-        lasten = en
         For i = 1 To PointCount
             If SquareLetters(i) = en Then
                 lastxccc = SquareX(i)
@@ -97,7 +96,6 @@ Partial Public Class GpsForm
         Dim recordln As Integer
         Dim ilast As Integer
         '---------------------------------------------------
-        lastselfile = ""                   'Force re-read of the file.
         recordln = 0
         linemyp = 0
         lenin = Len(txtin)
@@ -733,6 +731,8 @@ Partial Public Class GpsForm
         Loop
 1:      NoButton.Visible = False
         YesButton.Visible = False
+        ' The hidden button would keep the focus and take Enter away from typing.
+        Me.Focus()
         Me.Refresh()
     End Sub   'asks answer a yes-no question
     '----------------------------------------------------------

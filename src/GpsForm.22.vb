@@ -512,18 +512,19 @@ Partial Public Class GpsForm
 		' NULL means nothing was found, and the current destination is kept.
 		If namd = "NULL" Then
 			sayanddisp("I can't find " + catnamsel, "icantfin.wav")
-			wavdest = destinatwav
+			wavdest = destinatwav : searching = 0 : onspeak = oldonspeak
 			Exit Sub
 		End If
 		dobusy(System.Drawing.Color.Cyan, "S") : FormatLatLonText(latd, lond, gd)
 		inbox.Text = gd
 		dogotfind(latd, lond, namd, myWav, gd, refm, nfound)
+		onspeak = oldonspeak
 
 	End Sub
 
 	Sub dogotfind(ByVal lat As Single, ByVal lon As Single, ByVal nam As String, ByVal wav As String, ByVal g As String, ByVal refmore As String, ByVal nfound As Integer)
 		On Error Resume Next
-		Dim oldonspeak As Integer
+		Dim oldonspeak As Integer = onspeak
 		Dim gx As String
 		Dim latd As Single, lond As Single
 

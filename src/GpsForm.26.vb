@@ -1282,6 +1282,69 @@ Partial Public Class GpsForm
 
     End Sub
 
+    Private Sub butcat_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles butcat.Click
+
+        On Error Resume Next
+
+        buttonfeedback(0)
+
+        Dim objReader As StreamReader
+        Dim tl, ticon, ta As String
+        Dim n, i, ntots As Integer
+        Dim x, y As Single
+        Dim bmp As Bitmap
+
+        ' The page is laid out as whatmenu_MouseDown reads a tap: two to a row, 50 high from 20,
+        ' nwhatperpage to a page, each page one screen height below the last.
+        nwhatperpage = Int(((dheight / _vgaFactor) - 20) / 50) * 2
+        objReader = File.OpenText(_dataPath & "gpssfind.txt")
+        tl = objReader.ReadLine
+        getval(tl, ntots)
+        nwhatpages = Int((ntots - 1) / nwhatperpage) + 1
+        nwhatpage = 1
+
+        ' The page drawn once is kept in whatmenu.bmp until a tap in its top-right corner.
+        If whatdonebefore > 0 Then
+            bmp = New Bitmap(_dataPath & "whatmenu.bmp")
+        Else
+            bmp = New Bitmap(dwidth, nwhatpages * dheight)
+            Dim grafx As Graphics = Graphics.FromImage(bmp)
+            Dim myFont1 As New Font("Arial", 8, FontStyle.Bold)
+            Dim br As New SolidBrush(System.Drawing.Color.White)
+            grafx.Clear(System.Drawing.Color.DarkBlue)
+            For n = 0 To ntots - 1
+                ' Each line is picture, wave, places file and the quoted caption.
+                tl = objReader.ReadLine
+                i = 1
+                getstr(tl, i, ticon)
+                getstr(tl, i, ta)
+                getstr(tl, i, ta)
+                ta = Mid(tl, i, Len(tl) - i + 1)
+                If Mid(ta, 1, 1) = Chr(34) Then ta = Mid(ta, 2, Len(ta) - 2)
+                x = (n Mod 2) * dwidth / 2
+                y = Int(n / nwhatperpage) * dheight + (20 + Int((n Mod nwhatperpage) / 2) * 50) * _vgaFactor
+                grafx.DrawImage(New Bitmap(_dataPath & ticon), x + 4 * _vgaFactor, y + 8 * _vgaFactor, bsize, bsize)
+                grafx.DrawString(ta, myFont1, br, New RectangleF(x + bsize + 8 * _vgaFactor, y + 8 * _vgaFactor, dwidth / 2 - bsize - 10 * _vgaFactor, bsize))
+            Next
+            bmp.Save(_dataPath & "whatmenu.bmp", System.Drawing.Imaging.ImageFormat.Bmp)
+            whatdonebefore = 1
+        End If
+        objReader.Close()
+
+        whatmenu.Image = bmp
+        whatmenu.Left = 0 : whatmenu.Top = 0
+        whatmenu.Width = dwidth : whatmenu.Height = nwhatpages * dheight
+        whatmenu.Visible = True
+        whatmenu.BringToFront()
+        If nwhatpages > 1 Then
+            bwhatpage.Top = dheight - bwhatpage.Height
+            bwhatpage.Left = dwidth - bwhatpage.Width
+            bwhatpage.Visible = True
+            bwhatpage.BringToFront()
+        End If
+
+    End Sub
+
     Private Sub whatmenu_click(ByVal sender As Object, ByVal e As System.EventArgs) Handles whatmenu.Click
 
     End Sub
@@ -1386,13 +1449,6 @@ Partial Public Class GpsForm
 
         End If
 
-        ' Picking the same category twice in a row plots its places on the map.
-        If selfile = lastselfile Then
-            plotonmap()
-        Else
-            lastselfile = selfile
-        End If
-
         searchtxt = ""
         nfound = 0
         ' Earlier search results in ifound 1 to 100 are cleared for the new category.
@@ -1419,6 +1475,13 @@ Partial Public Class GpsForm
             mapmode = 0
             readrgifile()
             forcemaprefresh()
+        End If
+
+        ' Picking the same category twice in a row plots its places on the map.
+        If selfile = lastselfile Then
+            plotonmap()
+        Else
+            lastselfile = selfile
         End If
 
     End Sub

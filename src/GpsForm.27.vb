@@ -172,7 +172,7 @@ nextline:
         ' read in GB, NY or UM background bitmap
         Dim mapbitNM As System.Drawing.Bitmap
         mapbitNM = New System.Drawing.Bitmap(_dataPath + mapbmp)
-        mapbit = mapbitNM
+        If mapbitNM IsNot Nothing Then mapbit = mapbitNM
 
         MapPicture.Image = mapbit
 

@@ -409,7 +409,7 @@ skip1:
         On Error Resume Next
         Dim iab As Integer
 
-        iab = ea.KeyValue
+        iab = ea.KeyCode
         If iab = 0 Then Exit Sub
         lastkey.Text = "K/B=" & iab
         lastkey.Refresh()
@@ -469,14 +469,14 @@ skip1:
         End If
 
         ' These keys are remapped so Chr gives "." and "-". Letter and digit keys already have
-        ' ASCII key values.
+        ' ASCII key values; other keys (Shift, arrows, numpad) add nothing to the text.
         If iab = 190 Then iab = 46 '        full stop
         If iab = 189 Then iab = 45 '        hyphen/minus
 
         If iab <> 13 Then
             If iab = 8 And Len(searchtxt) > 0 Then
                 searchtxt = Mid(searchtxt, 1, Len(searchtxt) - 1)
-            Else
+            ElseIf iab = 32 Or iab = 45 Or iab = 46 Or (iab >= 48 And iab <= 90) Then
                 searchtxt = searchtxt & Chr(iab)
             End If
             traceit(searchtxt)

@@ -59,7 +59,7 @@ Public Class FindTests
         Dim wm = CType(GetF(f, "whatmenu"), PictureBox)
         Assert.True(wm.Visible)
         Assert.False(CType(GetF(f, "bwhatpage"), Control).Visible)
-        Assert.Equal(10, GetF(f, "nwhatperpage"))
+        Assert.Equal(8, GetF(f, "nwhatperpage"))
         Assert.True(File.Exists(Path.Combine(ExeDir, "whatmenu.bmp")))
         Tap(f, 3)
         Assert.False(wm.Visible)

@@ -578,7 +578,7 @@ Partial Public Class GpsForm
             wavdest = nextl
 
             ghome = fstreamdf.ReadLine
-            ghome = Trim(Mid(ghome, 1, 20))
+            ghome = Trim(Mid(ghome, 1, 24))
 
             nextl = fstreamdf.ReadLine 'comport not in use
             gpscomport = nextl

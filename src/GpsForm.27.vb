@@ -374,6 +374,8 @@ nextline:
 
         ' The menu is only rebuilt from the new file when MyPlaces is the selected place file.
         newmyplaces()
+        ' The deleted record's number now names the next record, so a new FIND is needed.
+        linemyp = 0
         sayok()
     End Sub
 
@@ -389,7 +391,10 @@ nextline:
             For i = 1 To 100
                 ifound(i) = 0
             Next
+            ' putinmenu leaves linemyp at its 10th search, so the found place's record is kept.
+            i = linemyp
             putinmenu()
+            linemyp = i
 
         End If
 

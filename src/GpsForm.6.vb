@@ -424,6 +424,7 @@ Partial Public Class GpsForm
             ' wave and a third field, then the display name as the rest of the line.
             If nhomes <> 6 Then
                 MsgBox("Sorry: only 6 allowed in PPCHOMES.TXT")
+                nhomes = 0
             Else
                 For il = 1 To nhomes
                     rline = mhome.ReadLine

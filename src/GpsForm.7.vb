@@ -28,9 +28,16 @@ Partial Public Class GpsForm
         If Not File.Exists(thefile1) Then Exit Sub
         Dim reader1 As StreamReader
         Dim writer2 As StreamWriter
+        ' The old records are written again without their END line, so the new ones go in
+        ' front of END. A new file gets the 2 header lines that the readers skip.
+        Dim lines() As String = {"$LGEO.GTX geocaches", "converted from geocaching.loc"}
+        If File.Exists(thefile2) Then lines = File.ReadAllLines(thefile2)
 
         reader1 = File.OpenText(thefile1)
-        writer2 = File.AppendText(thefile2)
+        writer2 = File.CreateText(thefile2)
+        For t1 = 0 To UBound(lines)
+            If InStr(lines(t1), "END,END") = 0 Then writer2.WriteLine(lines(t1))
+        Next t1
         tline = ""
         t2 = 1
         Do While reader1.EndOfStream = False
@@ -95,9 +102,10 @@ Partial Public Class GpsForm
 skip1:
         Loop
         reader1.Close()
+        writer2.WriteLine("END,END,END,END,END")
         writer2.Close()
-        ' The source is deleted once converted. Because the output is opened for append, a second
-        ' run on the same file would otherwise add duplicate waypoints.
+        ' The source is deleted once converted. Because the old records are kept, a second run
+        ' on the same file would otherwise add duplicate waypoints.
         File.Delete(thefile1)
         MsgBox("geocaching.loc data converted and appended to $LGEO.GTX")
     End Sub

@@ -726,6 +726,11 @@ Partial Public Class GpsForm
         YesButton.BringToFront()
         NoButton.BringToFront()
         Me.Refresh()
+        ' Under Mono the control whose Click asked keeps the mouse until that Click ends, so
+        ' without this a tap on YES or NO would go to it again.
+        For Each c As Control In Controls
+            c.Capture = False
+        Next
         Do
             If _yesNoAnswer >= 0 Then GoTo 1
             Application.DoEvents()

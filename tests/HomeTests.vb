@@ -56,8 +56,15 @@ Public Class HomeTests
         AnswerNext(f, False)
         Click(f, "butmypg")
         Assert.DoesNotContain("Alpha", DataFile("GPSS.GTX"))
-        AnswerNext(f, True)
+        ' The tap on butmypg holds the mouse; YES must get it while the question waits.
+        Dim button = CType(GetF(f, "butmypg"), Control), held As Boolean = True
+        button.Capture = True
+        f.BeginInvoke(New MethodInvoker(Sub()
+                                            held = button.Capture
+                                            Click(f, "YesButton")
+                                        End Sub))
         Click(f, "butmypg")
+        Assert.False(held)
         Assert.Contains("Shall I save this as Alpha ?", Said)
         Assert.Contains(",Alpha," & vbLf & "END", DataFile("GPSS.GTX"))
         AnswerNext(f, False)

@@ -48,8 +48,8 @@ Public Class HomeTests
     Public Sub MyPlacesSaveAndDeleteTheNamedPlace()
         ResetData()
         Dim f = StartForm()
-        ' Category 2 of gpssfind.txt, My places (right half of the first row).
-        Run(f, "whatmenu_MouseDown", Nothing, New MouseEventArgs(MouseButtons.Left, 1, CInt(GetF(f, "dwidth")) - 5, CInt(45 * GetF(f, "_vgaFactor")), 0))
+        ' Category 4 of gpssfind.txt, My places (right half of the second row).
+        Run(f, "whatmenu_MouseDown", Nothing, New MouseEventArgs(MouseButtons.Left, 1, CInt(GetF(f, "dwidth")) - 5, CInt(95 * GetF(f, "_vgaFactor")), 0))
         Assert.Equal("GPSS.GTX", GetF(f, "selfile"))
         Dim name = CType(GetF(f, "gps2myplacesnam"), Control)
         name.Text = "Alpha"

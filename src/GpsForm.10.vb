@@ -85,7 +85,7 @@ Partial Public Class GpsForm
         gg = Graphics.FromImage(findspotbit)
         Dim xc, yc As Single
         LatLonToPixel(latfind, lonfind, xc, yc)
-        If xc = ReservedOffsetY And yc = _cycleSpeed Then Exit Sub
+        If latfind = 0 And lonfind = 0 Then Exit Sub
         Dim d As Single
         d = findspot.Width
         findspot.Top = yc - d / 2
@@ -609,11 +609,11 @@ Partial Public Class GpsForm
 
             'automated selection
             j = 1 : znew = 9999999
-            ' Ties go to the later map because equal scores are not skipped. When no map
-            ' qualified, every score is 9999999 and j ends on the last map.
+            ' Ties go to the earlier map because equal scores are skipped. When no map
+            ' qualified, every score is 9999999 and j stays on map 1, the world.
             For i = 1 To _mapCount
                 'capture smallest and choose that
-                If _mapScores(i) > znew Then Continue For
+                If _mapScores(i) >= znew Then Continue For
                 znew = _mapScores(i) : j = i
             Next
         End If

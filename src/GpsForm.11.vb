@@ -16,6 +16,8 @@ Partial Public Class GpsForm
 
         If m <> mapn Then
             mapn = m
+            ' A vector map has no such picture, so a reload of mapbmp cannot cover its drawing.
+            mapbmp = desname(mapn) + ".BMP"
             ' Set while the map changes and cleared at the end of the sub, whichever branch ran.
             timer1off = 1
             If tileon(mapn) < 0 Then
@@ -74,7 +76,6 @@ Partial Public Class GpsForm
                 timer1off = 0
             Else
 
-                mapbmp = desname(mapn) + ".BMP"
                 mapcpr = desname(mapn) + ".CPR"
                 maplat1 = _mapLat1(mapn)
                 maplat2 = _mapLat2(mapn)

@@ -172,7 +172,7 @@ Partial Public Class GpsForm
                                     If seas = "W" Then la = -la
                                     inf = New System.IO.FileInfo(_dataPath & tilep)
                                     chkvec = inf.OpenRead
-                                    vecdat = New System.IO.BinaryReader(chkvec)
+                                    vecdat = New System.IO.BinaryReader(chkvec) : _compressedReadMode = 0
 
                                     ' Records come in two forms. A full record is x1, y1, x2, y2
                                     ' as Int16 and then an Int32 length word. A length word with
@@ -186,6 +186,7 @@ Partial Public Class GpsForm
                                             ivy2 = vecdat.ReadInt16
                                             slen = vecdat.ReadInt32
                                             If slen < 0 Then
+                                                nxtlen = slen : savx2 = ivx2 : savy2 = ivy2
                                                 slen = slen And &H7FFFFFFF : _compressedReadMode = 1
                                             End If
                                         Else
@@ -265,6 +266,7 @@ Partial Public Class GpsForm
             If gotvec = 0 Then noroads = 1 : timer1off = 0 : showorhide() : Exit Sub
         End If
 data0:
+        On Error GoTo -1
         On Error Resume Next
         gr = Graphics.FromImage(mapbit) : gr.Clear(Color.LightGray)
         dobusy(Color.Cyan, "U")
@@ -391,15 +393,10 @@ data0:
                                             namesfile = namesfile & "$.VEC"
                                             inf2 = New System.IO.FileInfo(_dataPath & namesfile)
                                             Dim chkvec2 As System.IO.FileStream = inf2.OpenRead
-                                            sr = New System.IO.StreamReader(chkvec2)
-                                            If Not (namesfile = iltry) Then
-                                                If Not Len(iltry) = 0 Then sr.Close()
-                                                chkvec2 = inf2.OpenRead
-                                                iltry = namesfile
-                                            End If
                                             traceit("drawing names " & namesfile & " ...")
-                                            chkvec2.Seek(liv - 1, System.IO.SeekOrigin.Current)
-                                            tx = sr.ReadLine
+                                            chkvec2.Seek(liv - 1, System.IO.SeekOrigin.Begin)
+                                            sr = New System.IO.StreamReader(chkvec2)
+                                            tx = sr.ReadLine : sr.Close()
                                             ' A name that was already drawn skips the segment, so
                                             ' each road name appears once.
                                             For jm = 1 To _queueIndex

@@ -238,10 +238,10 @@ nextline:
 
     Private Sub BMAPFIND_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BMAPFIND.Click
         buttonfeedback(3)
-        _hitIndex = mapmode
         If mapmode = 3 Then
             mapmode = _hitIndex
         Else
+            _hitIndex = mapmode
             mapmode = 3
         End If
         ttap = seconds() - 300
@@ -461,7 +461,7 @@ nextline:
 
     End Sub
 
-    Private Sub saytxt_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles curpos.MouseDown
+    Private Sub saytxt_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles saytxt.MouseDown
 
         On Error Resume Next
         stophelp = 1

@@ -656,7 +656,6 @@ Partial Public Class GpsForm
     ''' </summary>
     Public Sub drophp(ByVal lat As Single, ByVal lon As Single)
         On Error Resume Next
-        mapbit = MapPicture.Image
         If _hpCount < maxnohp Then
             _hpCount = _hpCount + 1
             lathp(_hpCount) = lat

@@ -42,8 +42,9 @@ Partial Public Class GpsForm
                 lat = latwhat(n)
                 lon = lonwhat(n)
                 mapll2xdyd(lat, lon, x, y)
-                ' The bounds are strict, so points on the bitmap's edge or outside it are skipped.
-                If x > 0 And x < _bitmapWidth And y > 0 And y < _bitmapHeight Then
+                ' The bounds are strict, so points on the bitmap's edge or outside it are skipped, and
+                ' so are unset slots at 0,0.
+                If x > 0 And x < _bitmapWidth And y > 0 And y < _bitmapHeight And (lat <> 0 Or lon <> 0) Then
                     ' The black strokes extend one pixel further and are drawn before the white
                     ' ones, so each white cross keeps a dark outline.
                     g.DrawLine(bp, CInt(x - d - 1), CInt(y - d - 1), CInt(x + d + 1), CInt(y + d + 1))

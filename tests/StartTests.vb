@@ -16,10 +16,9 @@ Public Class StartTests
         Assert.Equal(51.26F, CSng(GetF(f, "latdest")), 3)
         Assert.Equal(-1.26F, CSng(GetF(f, "londest")), 3)
         Assert.Equal("51.240000 -1.300000", GetF(f, "ghome"))
-        ' The built-in world map and the map from SUMAP.DES, chosen for "SU 50000 50000".
-        Assert.Equal(2, GetF(f, "_mapCount"))
-        Assert.Equal("Example area", GetF(f, "mapname")(2))
-        Assert.Equal(2, GetF(f, "mapn"))
+        ' The built-in world map and the three .DES maps; SUMAP.DES is chosen for "SU 50000 50000".
+        Assert.Equal(4, GetF(f, "_mapCount"))
+        Assert.Equal("Example area", GetF(f, "mapname")(GetF(f, "mapn")))
         Assert.Equal(14, GetF(f, "dmode"))
         Assert.Contains("Example House - home of the navigation software", Said)
         Assert.NotNull(CType(GetF(f, "MapPicture"), Windows.Forms.PictureBox).Image)

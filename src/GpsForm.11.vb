@@ -399,7 +399,9 @@ eofix:
         Dim j As Integer
         Dim bmp, bmp1 As Bitmap
 
-        If playspeed < 0 Then
+        ' A replay stands in for the GPS fix, without the "receiving" announcement that ends it.
+        If playon > 0 And playspeed <> 0 Then _gpsFixCount = 1 : _gotGpsFixLast = 1 : _lastGpsTime = seconds()
+        If playspeed < 0 And playon > 0 Then
             ' Reverse playback stops when it reaches the start of the file and resets the record
             ' button image.
             If playloc <= 0 Then
@@ -415,9 +417,9 @@ eofix:
             srplay.Close()
             srplay = File.OpenText(_dataPath & playfile)
             ' A StreamReader cannot step back, so rewinding reopens the file and reads forward
-            ' again to half of playloc. Lines shorter than GreenColorCode characters are skipped
+            ' again to playloc. Lines shorter than GreenColorCode characters are skipped
             ' over.
-            For i = 1 To playloc * 0.5
+            For i = 1 To playloc
                 ns = srplay.ReadLine
                 If Len(ns) < GreenColorCode Then ns = srplay.ReadLine
             Next i
@@ -448,7 +450,7 @@ eofix:
                     destion = 1
                     bmp1 = New Bitmap(_dataPath & "CHASE.BMP")
                     desti.Image = bmp1
-                Else
+                ElseIf ns <> "" Then
                     chaseon = 0
                 End If
                 ' The last line read is passed on once more, to takenmea or takenmea2 according to

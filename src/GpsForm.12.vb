@@ -237,7 +237,7 @@ Partial Public Class GpsForm
                 playwav(w75)
 
                 recftxt.BackColor = Color.White
-                playon = 0
+                playon = 0 : srplay.Close() : playspeed = 0
 
                 bmp1 = New System.Drawing.Bitmap(_dataPath + "BRECORDI.BMP")
                 brecordi.Image = bmp1

@@ -583,11 +583,11 @@ Partial Public Class GpsForm
             nextl = fstreamdf.ReadLine 'comport not in use
             gpscomport = nextl
 
-            ' Only the fourth character is kept, so "COM3" gives "3".
-            compars.Text = Mid(nextl, 4, 1)
+            ' The fourth and fifth characters are kept, so "COM3" gives "3" and "COM12" gives "12".
+            compars.Text = Trim(Mid(nextl, 4, 2))
             nextl = fstreamdf.ReadLine 'comport
             comport2 = nextl
-            nextl = Mid(nextl, 4, 1)
+            nextl = Trim(Mid(nextl, 4, 2))
             ' A fourth character of "L" is shown as "0".
             If nextl <> "L" Then
                 compars2.Text = (nextl)

@@ -479,7 +479,7 @@ Partial Public Class GpsForm
             If speed >= _speedThreshold Then
                 ' A reported course of exactly "0.00" is taken as missing, and heading is then
                 ' worked out from movement since the last heading point.
-                If hdg = "0.00" Then
+                If hdgs = "0.00" Then
                     lllltorb(latgpslast, longpslast, latgps, longps, _
                          rng, brg)
                     If rng > 0.003 Then
@@ -540,7 +540,7 @@ Partial Public Class GpsForm
             If Len(gggnum) = 0 Then Exit Sub
 
             Dim ns2 As String
-            getstr(nmea, r, gggtim)
+            gggtim = gggnum
             ns2 = Val(Mid(gggtim, 1, 2))
             a = Val(Mid(gggtim, 3))
             lat = ns2 + a / 60

@@ -32,7 +32,7 @@ Partial Public Class GpsForm
         End If
 
         If playspeed = 1 Then
-            playspeed = 0
+            lastplayspeed = playspeed : playspeed = 0
             displayit("||")
             Exit Sub
         End If

@@ -764,18 +764,18 @@ nextline:
         opennmefile.InitialDirectory = "\" + _dataPath + "\"
         mys = " recorded GPS data"
         translate(mys, myn)
-        opennmefile.Filter = "NME" + myn + "|*.nme"
+        opennmefile.Filter = "NME" + myn + "|*.nme;*.NME"
         opennmefile.ShowDialog()
         mys = opennmefile.FileName
         myn = mys
         For i = Len(myn) To 1 Step -1
-            If Mid(myn, i, 1) = "\" Then
+            If Mid(myn, i, 1) = "\" Or Mid(myn, i, 1) = "/" Then
                 myn = Mid(myn, i + 1, Len(myn) - i)
                 Exit For
             End If
         Next
         ' Only .NME files whose full path contains _dataPath are accepted, case ignored. myn holds the
-        ' part after the last backslash.
+        ' part after the last "\" or "/".
         If InStr(UCase(myn), ".NME") > 0 Then
             If InStr(UCase(mys), UCase(_dataPath)) > 0 Then
                 recftxt.Text = myn

@@ -761,7 +761,7 @@ nextline:
         Dim myn As String
 
 
-        opennmefile.InitialDirectory = "\" + _dataPath + "\"
+        opennmefile.InitialDirectory = _dataPath
         mys = " recorded GPS data"
         translate(mys, myn)
         opennmefile.Filter = "NME" + myn + "|*.nme;*.NME"

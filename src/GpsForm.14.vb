@@ -132,7 +132,7 @@ Partial Public Class GpsForm
                                 i2 = InStr(i1 + 1, r, "$")
                                 r1 = Mid(r, i1 + 1, i2 - i1 - 1)
                                 rd = Val(r1)
-                                If Math.Abs(hdg - rd) < daz Or Math.Abs(hdg2 - rd) < daz Then
+                                If Math.Abs(hdg - rd) < daz Or Math.Abs(hdg2 - rd) < daz Or Math.Abs(hdg - rd) > 360 - daz Or Math.Abs(hdg2 - rd) > 360 - daz Then
                                     If hdg <> -1 Then
                                         ' last condition added because of no heading from sim
                                         mindist2 = dist
@@ -554,7 +554,7 @@ Partial Public Class GpsForm
         gotrgdfile = 0
         rgifile = ""
         If destion <> 0 Then Call NameToRgiFile(namdest, rgifile)
-        _lastRgiFile = Nothing
+        _rgiCount = 0 : _lastRgiFile = ""
         Call loadrgi()
     End Sub
 
@@ -819,7 +819,7 @@ Partial Public Class GpsForm
             ' Reading stops at the first empty line, at end of file, or at maxwarn entries.
             Do While oRead.EndOfStream = False And Len(r) > 0 And nwarnings < maxwarn
                 r = oRead.ReadLine()
-                i = 1
+                i = 1 : x = 0 : y = 0
                 Call getstr(r, i, y)
                 Call getstr(r, i, x)
                 l = Mid(r, i, Len(r) - i + 1)

@@ -132,7 +132,7 @@ Partial Public Class GpsForm
             Dim b4q As Integer = usesoundq : usesoundq = 0
             sayanddisp(spdcam, "$LR.WAV")
             Dim b5 As Integer = onspeak : onspeak = 1
-            If spdlim > 0 Then
+            If Val(spdlim) > 0 Then
                 sound("SPEEDLIM.WAV")
                 sayinteger(spdlim) : endphrase()
             End If

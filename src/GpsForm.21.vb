@@ -379,7 +379,6 @@ Partial Public Class GpsForm
             Mid$(s, Len(s), 1) = "D"    'Try .RGD file
             If System.IO.File.Exists(_dataPath & s) = True Then
                 rginam = s
-                ' gotrgdfile is only ever set to 1 in this routine, never cleared.
                 gotrgdfile = 1
                 GoTo 10
             End If

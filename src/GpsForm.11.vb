@@ -552,8 +552,6 @@ eofix:
                 nmea3 = InStr(nmea2, "$GPRMC")
                 t = InStr(nmea2, "$GPGGA")
                 If (nmea3 > 0 Or t > 0) Then
-                    _gpsFixCount = 1
-                    _lastGpsTime = seconds()
                     ' While recording, the chase position is logged with a "CHASE" prefix, and
                     ' only when the checksum matches. The live chase position is applied only when
                     ' no playback is running.

@@ -22,15 +22,15 @@ Partial Public Class GpsForm
         ' The text box value is converted here, before readautop replaces bwind, so ftsk reflects
         ' what was typed. A value above 360 means a manual compass reading. In that case only the
         ' waypoint check runs, and only when the value is 500 or more.
+        ' From here on any failing step, such as a bad number in a file or a port error, is
+        ' skipped and the next line runs.
+        On Error Resume Next
         bwind = apwindt.Text
         If bwind > 360 Then
             ftsk = 1
         Else
             ftsk = 0
         End If
-        ' From here on any failing step, such as a bad number in a file or a port error, is
-        ' skipped and the next line runs.
-        On Error Resume Next
         '---------------------
         '   AUTOPILOTT ON :)
         '---------------------
@@ -39,7 +39,6 @@ Partial Public Class GpsForm
         Else
             _lastCheckTime = seconds()
         End If
-        _speedThreshold = 0.5
         monicom1()
         If _gpsFixCount = 0 Then
             clrshowsay()
@@ -282,7 +281,7 @@ Partial Public Class GpsForm
         taplast = _gpsSeconds
         ' A negative interval means the GPS clock passed midnight, so a day of seconds is added.
         If t1 < 0 Then t1 = t1 + 24 * 3600
-        tt = dautop * t1 / 1.85
+        tt = dautop * 3600 / t1 / 1.85
         s = Trim(Str(tt))
         If Len(s) > 3 Then s = Mid$(s, 1, 3)
         displayit("Speed is " + s + " knots (" + Str(Int(t1)) + " secs)")
@@ -315,7 +314,7 @@ Partial Public Class GpsForm
                 bwind = t2 * (1 - kwind) + (kwind * ci)
                 If bwind < 0 Then bwind = bwind + 360
                 If bwind > 360 Then bwind = bwind - 360
-                s = Trim(Str(bwind))
+                s = Trim(Str(Int(bwind)))
                 If Len(s) < 3 Then s = "0" + s
                 If Len(s) < 3 Then s = "0" + s
                 apwindt.Text = s
@@ -489,14 +488,13 @@ Partial Public Class GpsForm
         End If
     End Sub
     ''' <summary>
-    ''' Writes the 13 values in the order readautop reads them. If AUTOPDAT.TXT does not already
-    ''' exist, nothing is written.
+    ''' Writes the 13 values in the order readautop reads them, while the autopilot is on.
     ''' </summary>
     Public Sub saveautop()
         '------------------------
         'write current ap values into file
         '-----------------------
-        If System.IO.File.Exists(_dataPath & "AUTOPDAT.TXT") Then
+        If autopon > 0 Then
             System.IO.File.Delete(_dataPath & "AUTOPDAT.TXT")
             Dim myfile As System.IO.StreamWriter
             myfile = System.IO.File.AppendText(_dataPath & "AUTOPDAT.TXT")
@@ -540,8 +538,7 @@ Partial Public Class GpsForm
         End If
     End Sub
     ''' <summary>
-    ''' Latitude is cut to 7 characters and longitude to 4 decimals; negative values are passed as
-    ''' numbers instead.
+    ''' Latitude is cut to 7 characters and longitude to 4 decimals.
     ''' </summary>
     Public Sub saylatlon(ByVal lat As Single, ByVal lon As Single)
         On Error Resume Next
@@ -559,7 +556,7 @@ Partial Public Class GpsForm
             sound("degrees.wav")
             sound("north.wav")
         Else
-            saynumber5(-lat)
+            saynumber5(s1)
             sound("degrees.wav")
             sound("south.wav")
         End If
@@ -569,7 +566,7 @@ Partial Public Class GpsForm
             sound("degrees.wav")
             sound("east.wav")
         Else
-            saynumber5(-lon)
+            saynumber5(s2)
             sound("degrees.wav")
             sound("west.wav")
         End If

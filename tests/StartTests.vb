@@ -32,11 +32,11 @@ Public Class StartTests
         Dim f = StartForm()
         AnswerNext(f, True)
         Dim seen As New List(Of Integer)
-        For i = 1 To 6
+        For i = 1 To 7
             Click(f, "bmenu")
             seen.Add(GetF(f, "dmode"))
         Next
-        Assert.Equal({1, 5, 7, 9, 0, 14}, seen.ToArray())
+        Assert.Equal({1, 3, 5, 7, 9, 0, 14}, seen.ToArray())
         Assert.True(CType(GetF(f, "ZoomButton"), Windows.Forms.Control).Visible)
         f.Dispose()
     End Sub

@@ -23,11 +23,11 @@ Public Class ReplayTests
         Assert.Equal("SHORT.NME", Text(f, "recftxt"))
         Click(f, "BUTPLAY")
         Assert.Contains("OK - playing back SHORT.NME", Said)
-        ' bmenu leads from the replay screen to the map screen: 2, 14, 1, 5, 7, 9, 0.
-        For i = 1 To 6
+        ' bmenu leads from the replay screen to the map screen: 2, 14, 1, 3, 5, 7, 9, 0.
+        Do While CInt(GetF(f, "dmode")) <> 0
             If CInt(GetF(f, "dmode")) = 14 Then AnswerNext(f, True)
             Click(f, "bmenu")
-        Next
+        Loop
         For i = 1 To 3
             Run(f, "moniplay")
             Run(f, "moniall")

@@ -137,6 +137,7 @@ Public Class SettingsTests
         AnswerNext(f, True)
         Click(f, "bmenu")
         Click(f, "bmenu")
+        Click(f, "bmenu")
         Assert.Equal(5, GetF(f, "dmode"))
         Dim ptr = CType(GetF(f, "helpptr"), Control)
         Dim lefts As New List(Of Integer)

@@ -484,7 +484,7 @@ eofix:
         On Error Resume Next
         Dim ts As String = "?"
         translate(t, ts)
-        traceit(t)
+        traceit(ts)
     End Sub
 
     Sub monicom2()

@@ -245,8 +245,8 @@ Partial Public Class GpsForm
                 gpssnow = _dataPath + "GPSSLAST.TXT"
 
 
-                ' GPSSLAST.TXT holds position, altitude-available flag and altitude in metres, one
-                ' per line. For example, 100 m gives 328 ft.
+                ' GPSSLAST.TXT holds position, time and date, altitude-available flag and altitude
+                ' in metres, one per line. For example, 100 m gives 328 ft.
                 If System.IO.File.Exists(gpssnow) Then
 
 
@@ -257,6 +257,7 @@ Partial Public Class GpsForm
                     ' closes map - gets a new one
                     takelatlon(tlat, tlon)
                     '------------------
+                    cwords = filer.ReadLine ' time and date
                     cwords = filer.ReadLine
                     altavail = CInt(cwords)
 
@@ -478,6 +479,7 @@ Partial Public Class GpsForm
 
         ' says our gps pos each minute
         If tafter(tlastwaw) >= 60 Then
+            tlastwaw = seconds()
             If instru.Visible = True Then drawinstru()
             If onspeak > 0 Then
                 stopwaw = 0 ' flag to stop whereare sayings...

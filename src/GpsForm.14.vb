@@ -551,6 +551,8 @@ Partial Public Class GpsForm
         ' Names the RGI file of the destination (refmorefind, else namdest) and loads it at once.
         ' With no destination or no file, _rgiCount stays 0.
         On Error Resume Next
+        ' Every change of destination comes here, so the arrival warning starts again for it.
+        tdeson = seconds() : kmdestlast = 99
         gotrgdfile = 0
         rgifile = ""
         If destion <> 0 Then Call NameToRgiFile(namdest, rgifile)
@@ -787,7 +789,7 @@ Partial Public Class GpsForm
                 ' onspeak is forced to 1 for the announcement and restored afterwards.
                 f = onspeak
                 onspeak = 1
-                Call sound("we are near our destination")
+                Call display("we are near our destination")
                 sound("neardest.wav")
                 Call endphrase()
                 Call saydirdes()

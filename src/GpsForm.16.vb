@@ -566,7 +566,6 @@ Partial Public Class GpsForm
                 lonfind = londest
                 namfind = namdest
 
-                wavfind = wavdest
                 Dim don As New Bitmap(_dataPath & "DESTION.BMP")
                 DirectionsButton.Image = don
             End If 'if namdest = null
@@ -576,6 +575,7 @@ Partial Public Class GpsForm
             nextl = Trim(Mid(nextl, 1, 13))
             ' wavdest is taken from this line whatever the name line held.
             wavdest = nextl
+            If destion > 0 Then wavfind = wavdest
 
             ghome = fstreamdf.ReadLine
             ghome = Trim(Mid(ghome, 1, 20))

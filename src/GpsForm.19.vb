@@ -473,7 +473,7 @@ Partial Public Class GpsForm
                             kms = Int(km * 10.0!) / 10.0!
                             getstrv(kms, kmabr)
                             t2abr = kmabr + " miles"
-                            If kms = 1.0! Then d = "1 mile "
+                            If kms = 1.0! Then t2abr = "1 mile"
                             ug2 = kmabr + "m"
                         End If
                     Else
@@ -915,13 +915,13 @@ Partial Public Class GpsForm
         If syntax <> Japanese Then
 
             saydist(disbox)
-            If _ownHeading <> -1 Then saydirect(ocdest)
+            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And _altHeading <> -1) Then saydirect(ocdest)
         End If
 
 
         If syntax = Japanese Then
             sound("fromhere.wav")
-            If _ownHeading <> -1 Then saydirect(ocdest)
+            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And _altHeading <> -1) Then saydirect(ocdest)
             saydist(at1)
             sound("is.wav")
         End If
@@ -1057,7 +1057,7 @@ Partial Public Class GpsForm
         addshowsay(dirmov)
         Call calspdtxt(spdtxt, uni)
 
-        If spdtxt > 0 And hdg > 0 Then
+        If spdtxt > 0 And hdg >= 0 Then
             dirmov = " at " + spdtxt + " " + uni
             addshowsay(dirmov)
         End If
@@ -1066,7 +1066,7 @@ Partial Public Class GpsForm
         If syntax <> Japanese Then
             sound(movx)
 
-            If spdtxt > 0 And hdg > 0 Then
+            If spdtxt > 0 And hdg >= 0 Then
                 sound("at.wav")
 
                 saynumber(spdtxt)
@@ -1103,7 +1103,7 @@ Partial Public Class GpsForm
         End If
 
         ' From 10 up the speed is given as a whole number, below that with one decimal.
-        If speed > 10.0! Then
+        If spd > 10.0! Then
             dbx = Int(spd)
             spdtxt = dbx.ToString
         Else

@@ -18,6 +18,8 @@ Partial Public Class GpsForm
 		On Error Resume Next
 		Dim foreimage2 As New Bitmap(_dataPath & "BQUIET.BMP")
 		Dim foreimage3 As New Bitmap(_dataPath & "BOKSPEAK.BMP")
+		' Each option button redraws the menu here, so onspeak follows the options at once.
+		If talkwaw + talkvel + talktod + talketa + talkalt + talkgeo = 0 Then onspeak = 0 Else onspeak = 1
 
 		Dim dx As Single, i As Integer
 		Dim nn As Integer

@@ -403,12 +403,14 @@ Partial Public Class GpsForm
             End If
         End If
 
-        If ninq = 0 Then qpin = 1
+        ' An empty queue means a "we are" sequence, if any, has been said in full.
+        If ninq = 0 Then qpin = 1 : wawinprogress = 0
 
-        ' qpout is advanced before reading, matching qsound. When it reaches qpin the queue is
-        ' empty and both pointers go back to 1.
+        ' qpout is advanced before reading, matching qsound, and wraps from 100 to 1. When it
+        ' reaches qpin the queue is empty and both pointers go back to 1.
         If ninq > 0 Then
             qpout += 1
+            If qpout > 100 Then qpout = 1
             tsound = soundq(qpout)
             ninq -= 1
             If qpout = qpin Then
@@ -434,14 +436,16 @@ Partial Public Class GpsForm
 
     ''' <summary>
     ''' qpin is advanced before the store, so with both pointers at 1 the first item lands in slot
-    ''' 2, which is where Timer3 reads first. qpin minus qpout always equals ninq. Once 100 items
-    ''' are waiting, further sounds are dropped.
+    ''' 2, which is where Timer3 reads first. The queue is circular: qpin wraps from 100 to 1, and
+    ''' qpin minus qpout, modulo 100, equals ninq. Once 100 items are waiting, further sounds are
+    ''' dropped.
     ''' </summary>
     Sub qsound(ByVal wav As String)
         On Error Resume Next
         If ninq >= 100 Then Exit Sub
         ninq += 1
         qpin += 1
+        If qpin > 100 Then qpin = 1
         soundq(qpin) = wav
     End Sub
 

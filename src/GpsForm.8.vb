@@ -258,7 +258,7 @@ Partial Public Class GpsForm
     Public Sub dobusy(ByVal col As Color, ByVal txt As String)
         On Error Resume Next
         bbusy.BackColor = col
-        bbusy.Text = "?"
+        bbusy.Text = txt
         bbusy.Refresh()
     End Sub
 
@@ -302,7 +302,8 @@ Partial Public Class GpsForm
                     disboxubig = "Nmiles"
                 End If
             ElseIf v < 0.6 Then
-                'yards
+                'yards, from statute miles
+                If onnautical = 1 Then v = v * 1.15
                 vdisp = Int(v * 176) * 10
                 If speed < 10 Then vdisp = Int(v * 1760)
                 disboxv = Trim(vdisp.ToString)
@@ -359,6 +360,8 @@ Partial Public Class GpsForm
         End If
         'oclock
         If ocdest < 1 Then ocdest = ocdest + 12
+        ' A difference of -360 to -346 degrees gives -12 above, which is 12 o'clock too.
+        If ocdest < 1 Then ocdest = 12
         dirbox = ocdest & "oc"
         comma2dot(disboxv)
         disbox = disboxv & disboxu

@@ -1073,6 +1073,7 @@ Partial Public Class GpsForm
                 sound(uni + ".WAV")
             End If
         End If
+        showsay()
         endphrase()
     End Sub
 

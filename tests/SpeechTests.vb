@@ -48,6 +48,12 @@ Public Class SpeechTests
         Tick(f, "tlastwaw")
         Drain(f)
         Assert.Contains(" and 1 mile south of Example House", Said)
+        ' Zoomed out to the world map, its own places.
+        Click(f, "ZoomButton")
+        Assert.Equal("THEWORLD.WAW", GetF(f, "wawfile"))
+        Tick(f, "tlastwaw")
+        Drain(f)
+        Assert.Contains("we are 53 miles west of London", Said)
         ' The "we are" sequence is over, so the next map tap moves the cursor.
         Run(f, "domaptap", 100.0F, 100.0F)
         Assert.Equal(1, CInt(GetF(f, "xmode")))
@@ -70,6 +76,11 @@ Public Class SpeechTests
         Tick(f, "tsaydirmov")
         Drain(f)
         Assert.Contains("moving north  at 15 kmph", Said)
+        ' Spoken directly (as while a question waits), the text shows too.
+        Said.Clear()
+        SetF(f, "usesoundq", 0) : SetF(f, "_ownHeading", 90)
+        Run(f, "saydirmov")
+        Assert.Contains("moving east  at 15 kmph", Said)
         f.Dispose()
     End Sub
 

@@ -302,7 +302,8 @@ Partial Public Class GpsForm
                     disboxubig = "Nmiles"
                 End If
             ElseIf v < 0.6 Then
-                'yards, from statute miles
+                'yards
+                ' Yards are counted from statute miles, so nautical miles are turned back first.
                 If onnautical = 1 Then v = v * 1.15
                 vdisp = Int(v * 176) * 10
                 If speed < 10 Then vdisp = Int(v * 1760)

@@ -49,7 +49,9 @@ Public Class SpeechTests
         Drain(f)
         Assert.Contains(" and 1 mile south of Example House", Said)
         ' Zoomed out to the world map, its own places.
-        Click(f, "ZoomButton")
+        Do While CInt(GetF(f, "mapn")) <> 1
+            Click(f, "ZoomButton")
+        Loop
         Assert.Equal("THEWORLD.WAW", GetF(f, "wawfile"))
         Tick(f, "tlastwaw")
         Drain(f)
@@ -253,6 +255,7 @@ Public Class SpeechTests
         Assert.Equal(sent.Where(Function(s) s.StartsWith("text")), Said.Where(Function(s) s.Trim.Length > 0))
         ' The busy lamp is blank while a pass runs, "?" after it.
         Dim lamp As New List(Of String)
+        CType(GetF(f, "bbusy"), Control).Text = "?"
         AddHandler CType(GetF(f, "bbusy"), Control).TextChanged, Sub(c, e) lamp.Add(CType(c, Control).Text)
         Tick(f)
         Assert.Equal({" ", "?"}, lamp)

@@ -618,6 +618,7 @@ Partial Public Class GpsForm
                 display("Altitude is not available")
             End If
             sound("altisnot.wav")
+            endphrase()
         Else
             Dim fa As Single
             Dim f2 As String

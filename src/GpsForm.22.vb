@@ -318,6 +318,8 @@ Partial Public Class GpsForm
 		End If
 		For i = 1 To GreenColorCode
 			mapll2xdyd(latwhat(i), lonwhat(i), ReservedOffsetX, _angleDelta2)
+			' mapll2xdyd gives the original bitmap's pixels; the tap is in the displayed, stretched ones.
+			If _originalBitmapWidth < dwidth Or _originalBitmapHeight < dheight Then ReservedOffsetX = ReservedOffsetX * _bitmapWidth / _originalBitmapWidth : _angleDelta2 = _angleDelta2 * _bitmapHeight / _originalBitmapHeight
 			' A tap within 7 pixels of a point that has more-info opens that info instead of
 			' moving the cursor.
 			If Math.Abs(xx - ReservedOffsetX) < 7 And Math.Abs(yy - _angleDelta2) < 7 Then

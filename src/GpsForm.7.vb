@@ -277,6 +277,7 @@ skip1:
                 Loop
                 MsgBox(iwr)
                 Me.Close()
+                Exit Sub
             End If
         End If
 
@@ -578,6 +579,7 @@ skip1:
         tkeyboard = seconds()
 
         If UCase(p) = "RGI" Then
+            searchtxt = ""
             'play extra speak
             If _rgiCount > 0 Then
                 Dim ir As Integer

@@ -99,6 +99,25 @@ Public Class FindTests
     End Sub
 
     <Fact>
+    Public Sub TapOnAPlaceCrossShowsItsMoreInfo()
+        ResetData()
+        Dim f = StartForm()
+        Click(f, "butcat")
+        Tap(f, 2)
+        ' The Red Lion's cross where it shows: on the stretched start map, then on the county map.
+        For Each zoom In {False, True}
+            If zoom Then Click(f, "ZoomButton") : SetF(f, "dmode", 14)
+            Dim a() As Object = {51.252F, -1.278F, 0F, 0F}
+            Run(f, "LatLonToPixel", a)
+            Run(f, "map_MouseDown", Nothing, New MouseEventArgs(MouseButtons.Left, 1, CInt(a(2) + GetF(f, "xpanlast")), CInt(a(3) + GetF(f, "ypanlast")), 0))
+            Assert.Equal(10, GetF(f, "dmode"))
+            Assert.Equal("REDLION", GetF(f, "refmorefind"))
+        Next
+        Assert.Equal("County map", GetF(f, "mapname")(GetF(f, "mapn")))
+        f.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub TypedPositionIsTheDestinationAndTypedNamesAreSearched()
         ResetData()
         Dim f = StartForm()
@@ -117,6 +136,9 @@ Public Class FindTests
         SetF(f, "_rgiCount", 0)
         Type(f, Keys.R, Keys.G, Keys.I, Keys.Enter)
         Assert.Equal("Sorry: no RGI file is yet selected.", Said.Last(Function(t) t.Trim() <> ""))
+        AnswerNext(f, False)
+        Type(f, Keys.C, Keys.H, Keys.U, Keys.R, Keys.C, Keys.H, Keys.Enter)
+        Assert.Equal("Church Cache", GetF(f, "namfind"))
         f.Dispose()
     End Sub
 

@@ -38,6 +38,12 @@ Public Class MapTests
         Dim f = StartForm()
         Assert.Equal(4, GetF(f, "_mapCount"))
         Assert.Equal("Example area", MapName(f))
+        ' Straight from the start map to the vector map: its drawing shows on the screen.
+        Run(f, "automapll", 51.8F, -1.5F)
+        f.Refresh()
+        Dim shot As New Drawing.Bitmap(1, 1)
+        Drawing.Graphics.FromImage(shot).CopyFromScreen(f.PointToScreen(New Drawing.Point(100, 100)), Drawing.Point.Empty, shot.Size)
+        Assert.Equal(Drawing.Color.LightGray.ToArgb(), shot.GetPixel(0, 0).ToArgb())
         SetF(f, "startingup", 0)
         For Each c In {"51.45 -1.7 County map", "51.8 -1.5 Example roads", "40 10 The World", "51.25 -1.3 Example area", "89.9 0 The World"}
             Dim w = c.Split(" "c)

@@ -163,6 +163,31 @@ Public Class SettingsTests
         f.Dispose()
     End Sub
 
+    ' With AA.TMP the two warnings show, the window closes and start-up goes no further.
+    <Fact>
+    Public Sub CopyCheckWarnsAndEndsTheProgram()
+        ResetData()
+        File.WriteAllText(Data("AA.TMP"), "made for this test" & vbLf)
+        Dim f As New GpsApp.GpsForm(), warnings As Integer = 0
+        Dim answer As New Timer With {.Interval = 300}
+        AddHandler answer.Tick, Sub()
+                                    For Each box In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToArray()
+                                        warnings += 1 : box.Close()
+                                    Next
+                                End Sub
+        answer.Start()
+        f.Show()
+        Dim t0 As Date = Now
+        Do While Not f.IsDisposed And (Now - t0).TotalSeconds < 60
+            Application.DoEvents()
+        Loop
+        answer.Dispose()
+        File.Delete(Data("AA.TMP"))
+        Assert.Equal(2, warnings)
+        Assert.True(f.IsDisposed)
+        Assert.False(CType(GetF(f, "Timer1"), Timer).Enabled)
+    End Sub
+
     ' saveregi always ends in a MsgBox, so the wrong key is tested as the next start reads it.
     <Fact>
     Public Sub WrongKeyLeavesTheProgramUnregistered()

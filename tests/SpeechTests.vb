@@ -191,6 +191,10 @@ Public Class SpeechTests
         Tick(f)
         Drain(f)
         Assert.DoesNotContain(Said, Function(s) s.StartsWith("Altitude"))
+        ' No altitude: said in its own turn.
+        SetF(f, "altavail", 0)
+        Tick(f, "tlastwaw")
+        Assert.Equal({"Altitude is not available", "altisnot.wav"}, Drain(f).Where(Function(s) s <> ""))
         f.Dispose()
     End Sub
 
@@ -226,6 +230,7 @@ Public Class SpeechTests
         Assert.Contains("moving north east  at 31 mph", Said)
         Assert.Contains("0.7 miles ahead of us at your 12 o'clock", Said)
         Assert.Contains(Said, Function(s) s.StartsWith("ETA is "))
+        Assert.Equal({"Altitude is not available", "altisnot.wav"}, q.Skip(q.Count - 2))
         f.Dispose()
     End Sub
 

@@ -32,6 +32,7 @@ Partial Public Class GpsForm
         c = New Pen(Color.Black, 3 + i / 4)
         curposg.DrawLine(c, aa - i - 1, aa, aa + i + 1, aa)
         curposg.DrawLine(c, aa, aa - i - 1, aa, aa + i + 1)
+        c.Dispose()
         c = New Pen(Color.White, 1 + i / 4)
         curposg.DrawLine(c, aa - i, aa, aa + i, aa)
         curposg.DrawLine(c, aa, aa - i, aa, aa + i)
@@ -49,6 +50,7 @@ Partial Public Class GpsForm
         Dim e As Object
         e = New Pen(Color.White, 2)
         curposg.DrawEllipse(e, kk, w, mm, nn)
+        c.Dispose() : d.Dispose() : e.Dispose()
 
 
         ' A negative heading draws no arrow. 0 points up and angles grow clockwise; r turns
@@ -72,6 +74,7 @@ Partial Public Class GpsForm
             xx = aa + rr * Sin(tt * r)
             yy = aa - rr * Cos(tt * r)
             curposg.DrawLine(a, aa, aa, xx, yy)
+            a.Dispose()
         End If
 
 
@@ -85,7 +88,7 @@ Partial Public Class GpsForm
         gg = Graphics.FromImage(findspotbit)
         Dim xc, yc As Single
         LatLonToPixel(latfind, lonfind, xc, yc)
-        If latfind = 0 And lonfind = 0 Then Exit Sub
+        If latfind = 0 And lonfind = 0 Then gg.Dispose() : Exit Sub
         Dim d As Single
         d = findspot.Width
         findspot.Top = yc - d / 2
@@ -100,6 +103,7 @@ Partial Public Class GpsForm
         gg.DrawLine(p, d, d, 0, d)
         gg.DrawLine(p, 0, d, 0, 0)
         findspot.Image = findspotbit
+        gg.Dispose() : p.Dispose()
         ' Shown only when both coordinates exceed 10 pixels; otherwise the marker keeps its
         ' previous visibility.
         If xc > 10 And yc > 10 Then findspot.Visible = True
@@ -227,6 +231,7 @@ Partial Public Class GpsForm
             Exit Sub
         End If
 
+        r.Close()
         MsgBox("GPSS.COM corrupted, so I will find the GPS.")
 
         ' A second call while a search is running stops it instead of restarting it.

@@ -239,7 +239,6 @@ Partial Public Class GpsForm
                                         tile = Mid(line, i, 15)
                                         i = i + 16
                                         Call g2latlon(tile, tlat, tlon)
-                                        If tlat > 58.2 Then MsgBox("t=" & line)
                                         mapll2xdyd(tlat, tlon, xdsp1, ydsp1)
                                         If nseg > 1 Then
                                             ' A segment is drawn only when both its ends lie below
@@ -276,6 +275,7 @@ eofix:
             atcsr.Close()
             MapPicture.Image = mapbit
             MapPicture.Refresh()
+            pr.Dispose() : pen1.Dispose()
         End If
 
     End Sub
@@ -568,7 +568,7 @@ eofix:
                         If playon = 0 Then
                             takenmea2(nmea2)
                         End If
-                    Else
+                    ElseIf playon = 0 Then
                         takenmea2(nmea2)
                     End If
                 End If

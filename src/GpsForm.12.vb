@@ -263,6 +263,7 @@ Partial Public Class GpsForm
 
                     cwords = filer.ReadLine
                     If Val(cwords) > 0 Then altm = CInt(cwords) : altft = CInt(altm * 3.281)
+                    filer.Close()
 
                     _hpCount = 0
 

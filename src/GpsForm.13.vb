@@ -369,8 +369,8 @@ Partial Public Class GpsForm
         ivane = CInt(64 - vautop * 126 / Math.Abs(May))
         If ivane < 0 Then ivane = 0
         If ivane > 126 Then ivane = 126
-        ' Without a destination the vane is centred.
-        If destion = 0 Then ivane = 64
+        ' Without a destination, or without the scale that AUTOP.TXT gives May, the vane is centred.
+        If destion = 0 Or May = 0 Then ivane = 64
         If destion = 0 Then vautop = 0
         ' The port is reopened before every servo write, and the two sleeps block the calling
         ' thread for about two seconds.
@@ -518,6 +518,9 @@ Partial Public Class GpsForm
     ''' Each line is converted to its field's type, so the lines must stay in saveautop's order.
     ''' </summary>
     Public Sub readautop()
+        ' A line that does not convert is skipped and keeps the earlier value, so the file is
+        ' still read to its end and closed.
+        On Error Resume Next
         If System.IO.File.Exists(_dataPath & "AUTOPDAT.TXT") Then
             Dim myfile As System.IO.StreamReader
             myfile = System.IO.File.OpenText(_dataPath & "AUTOPDAT.TXT")

@@ -623,7 +623,7 @@ Partial Public Class GpsForm
         Else
             gotnodes = 0
         End If
-        If r <> _lastLabel Then
+        If r <> _lastLabel And gotnodes = 1 Then
             _lastLabel = r
             Dim fi As New System.IO.FileInfo(_dataPath & r)
             Dim fs As System.IO.FileStream = fi.OpenRead
@@ -653,10 +653,12 @@ Partial Public Class GpsForm
         gBoard = MapPicture.CreateGraphics()
         If destion = 0 Or gotnodes = 0 Or routeon = 0 Then
             MapPicture.Image = mapbit
+            g.Dispose() : gBoard.Dispose()
             Exit Sub
         End If
         If gotrgdfile = 0 Then
             MapPicture.Image = mapbit
+            g.Dispose() : gBoard.Dispose()
             Exit Sub
         End If
         n = nodeneargps
@@ -678,6 +680,7 @@ Partial Public Class GpsForm
             n = nextnode(n)
         Loop
         MapPicture.Image = mapbit
+        g.Dispose() : gBoard.Dispose() : myPen.Dispose()
     End Sub
 
     Sub removemapcpr()
@@ -842,9 +845,9 @@ Partial Public Class GpsForm
                     End If
                 End If
             Loop
-            oRead.Close()
             Call traceitran(Str(nwarnings) & " speed warnings loaded")
         End If
+        oRead.Close()
     End Sub
     Sub savewarningd()
         On Error Resume Next

@@ -142,6 +142,7 @@ Partial Public Class GpsForm
             abortspeak = 0
             endphrase()
             onspeak = b5 : usesoundq = b4q
+            g.Dispose()
         End If
     End Sub
     Sub takelatlon(ByVal lat As Single, ByVal lon As Single)
@@ -196,14 +197,14 @@ Partial Public Class GpsForm
         End If
 
         If _isUkGrid(mapn) = 0 Then
-            lon = maplon1 + xd * (maplon2 - maplon1) / _bitmapWidth
-            lat = maplat1 + (_bitmapHeight - yd) * (maplat2 - maplat1) / _bitmapHeight
+            lon = maplon1 + xd * (maplon2 - maplon1) / mapdw
+            lat = maplat1 + (mapdh - yd) * (maplat2 - maplat1) / mapdh
         Else
             Dim x1 As Single, y1 As Single, xd1 As Single, yd1 As Single, x2 As Single, y2 As Single
             LatLonToEastNorth(maplat1, maplon1, x1, y1)
             LatLonToEastNorth(maplat2, maplon2, xd1, yd1)
-            x2 = x1 + xd * (xd1 - x1) / _bitmapWidth
-            y2 = y1 + (_bitmapHeight - yd) * (yd1 - y1) / _bitmapHeight
+            x2 = x1 + xd * (xd1 - x1) / mapdw
+            y2 = y1 + (mapdh - yd) * (yd1 - y1) / mapdh
             Call XyGridToLatLon(x2, y2, lat, lon)
         End If
     End Sub

@@ -533,6 +533,7 @@ Partial Public Class GpsForm
         If System.IO.File.Exists(fileaf) = True Then
             fstreamgf = System.IO.File.OpenText(fileaf)
             refmorefind = fstreamgf.ReadLine
+            fstreamgf.Close()
         End If
 
 
@@ -627,6 +628,7 @@ Partial Public Class GpsForm
             talketa = fstreamtq.ReadLine
             talkalt = fstreamtq.ReadLine
             talkgeo = fstreamtq.ReadLine
+            fstreamtq.Close()
         End If 'file exists
         ' If TALKUSER.TXT is missing the flags keep their current values, which are all zero on
         ' first use, so speech is off.

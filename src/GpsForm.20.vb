@@ -106,9 +106,9 @@ Partial Public Class GpsForm
         ma = Mid(t, 4, 2)
         hr = Val(ha)
         If hr < 12 Then
-            sound("gogo.wav")
-        Else
             sound("gozen.wav")
+        Else
+            sound("gogo.wav")
         End If
         sayinteger(ha)
         sound("ji.wav")

@@ -305,6 +305,7 @@ Partial Public Class GpsForm
         End If
 4:      If txt1.EndOfStream = False And cat <> "END" Then GoTo 3
 5:      txt1.Close()
+        map.Dispose() : Pen1.Dispose() : Pen2.Dispose()
         MapPicture.Image = mapbit
         MapPicture.Refresh()
     End Sub   'Make map
@@ -423,9 +424,12 @@ Partial Public Class GpsForm
         System.Threading.Thread.Sleep(3000) 'Wait 3 seconds
         comm2.DtrEnable = True
         System.Threading.Thread.Sleep(1000) 'Wait 1 second
-        ' The "+++" escape and the ATH0 command hang up a modem that ignores DTR. WriteLine also
-        ' appends the port's NewLine after the carriage return.
-        comm2.WriteLine("+++ATH0" & Chr(13))            'Software Hang up Modem
+        ' The "+++" escape, with a second of quiet before and after it, and the ATH0 command hang
+        ' up a modem that ignores DTR. WriteLine also appends the port's NewLine after the
+        ' carriage return.
+        comm2.Write("+++")
+        System.Threading.Thread.Sleep(1000) 'Wait 1 second
+        comm2.WriteLine("ATH0" & Chr(13))            'Software Hang up Modem
         System.Threading.Thread.Sleep(1000) 'Wait 1 second
     End Sub
     '---------------------------------------------------------------

@@ -181,6 +181,7 @@ Partial Public Class GpsForm
 		Next
 
 		talkmenu.Image = mngra
+		grafx.Dispose() : myFont1.Dispose() : br.Dispose() : myPen.Dispose()
 		ControlBox = False
 		MinimizeBox = False
 		Me.Refresh()

@@ -388,7 +388,7 @@ data0:
                                                 bvec = 90.0#
                                             End If
                                             lom = (MapPicture.Width * (CityLonM - maplon1)) / (maplon2 - maplon1)
-                                            lov = MapPicture.Height - (MapPicture.Height * (CityLatM - maplat1)) / latadd
+                                            lov = MapPicture.Height - (MapPicture.Height * (CityLatM - maplat1)) / (maplat2 - maplat1)
                                             LatLonToFileName(CityLatM, CityLonM, namesfile)
                                             namesfile = namesfile & "$.VEC"
                                             inf2 = New System.IO.FileInfo(_dataPath & namesfile)

@@ -320,6 +320,7 @@ Partial Public Class GpsForm
                 End If
             Next
         Next
+        gr1.Dispose() : gr.Dispose() : myfont.Dispose() : s.Dispose() : mypen.Dispose()
         Exit Sub
 
     End Sub
@@ -385,8 +386,9 @@ L0: End Sub
 
     Function seconds() As Single
         ' Local time of day from 0 to 86399, so 13:05:09 gives 47109; the count restarts at
-        ' midnight.
-        seconds = DateAndTime.Hour(DateAndTime.Now) * 3600 + DateAndTime.Minute(DateAndTime.Now) * 60 + DateAndTime.Second(DateAndTime.Now)
+        ' midnight. The three fields come from one reading of the clock.
+        Dim n As Date = DateAndTime.Now
+        seconds = DateAndTime.Hour(n) * 3600 + DateAndTime.Minute(n) * 60 + DateAndTime.Second(n)
     End Function
 
 End Class

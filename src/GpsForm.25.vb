@@ -83,6 +83,7 @@ Partial Public Class GpsForm
 						
 						Dim srvec As StreamReader
 						srvec = File.OpenText(_dataPath & vecname)
+						f1name = ""
 						
 						Do While srvec.EndOfStream = False
 							
@@ -150,6 +151,7 @@ Partial Public Class GpsForm
 							namfont = New Font("Arial", fsize / _vgaFactor, FontStyle.Bold)
 							nambrush = New SolidBrush(Color.Gray)
 							graphe.DrawString(f1name, namfont, nambrush, txtx, txty)
+							namfont.Dispose() : nambrush.Dispose()
 						End If
 						
 						'Now calculate suitable size for font
@@ -196,6 +198,7 @@ Partial Public Class GpsForm
 												placefont = New Font("Arial", llfa / _vgaFactor, FontStyle.Bold)
 												placebrush = New SolidBrush(Color.Black)
 												graphe.DrawString(nam, placefont, placebrush, txtx, txty)
+												placefont.Dispose() : placebrush.Dispose()
 											End If
 										End If
 									End If
@@ -208,6 +211,7 @@ Partial Public Class GpsForm
 				Next 
 			Next 
 		End If
+		graphe.Dispose()
 		
 	End Sub
 	

@@ -352,11 +352,10 @@ Partial Public Class GpsForm
 
         savecfg()
 
-        ' stophelp and abortspeak ask any running help or speech loop to end.
+        ' stophelp and abortspeak ask any running help or speech loop to end. The form is already
+        ' closing, so it is not asked to close again.
         stophelp = 1
         abortspeak = 1
-
-        Me.Close()
 
     End Sub
 
@@ -668,6 +667,7 @@ Partial Public Class GpsForm
 
         ' TMP.GTX is deleted first because AppendText would otherwise add to whatever an earlier
         ' run left in it.
+        Err.Clear()
         System.IO.File.Delete(tmpfile)
         objReader = File.OpenText(infile)
         objwriterf = File.AppendText(tmpfile)
@@ -682,12 +682,14 @@ Partial Public Class GpsForm
             n += 1
             If n > nchop Then
                 sayerror("Error copying GPSS.GTX to TMP.GTX")
+                objReader.Close() : objwriterf.Close()
                 Exit Sub
             End If
             If InStr(tline, "END,END") = 0 Then
                 objwriterf.WriteLine(tline)
                 If Len(tline) = 0 Then
                     sayerror("Error: blank line in GPSS.GTX")
+                    objReader.Close() : objwriterf.Close()
                     Exit Sub
                 End If
             Else
@@ -706,7 +708,8 @@ Partial Public Class GpsForm
 
 
         ' The original is deleted before being reopened with AppendText, so the copy back replaces
-        ' it instead of adding to it.
+        ' it instead of adding to it, unless any step of the copy failed.
+        If Err.Number <> 0 Then sayerror("Error copying GPSS.GTX to TMP.GTX") : Exit Sub
         System.IO.File.Delete(infile)
         objreaderf = File.OpenText(tmpfile)
         objwriterg = File.AppendText(infile)
@@ -1072,6 +1075,7 @@ Partial Public Class GpsForm
 
         End If
 
+        Err.Clear()
         System.IO.File.Delete(tmpfile)
 
         Dim objReader As StreamReader
@@ -1087,12 +1091,14 @@ Partial Public Class GpsForm
             n += 1
             If n > nchop Then
                 sayerror("Error copying GPSS.GTX to TMP.GTX")
+                objReader.Close() : objwriterf.Close()
                 Exit Sub
             End If
             If InStr(tline, "END,END") = 0 Then
                 objwriterf.WriteLine(tline)
                 If Len(tline) = 0 Then
                     sayerror("Error: blank line in GPSS.GTX")
+                    objReader.Close() : objwriterf.Close()
                     Exit Sub
                 End If
             Else
@@ -1109,6 +1115,8 @@ Partial Public Class GpsForm
         objwriterf.WriteLine("END,END,END,END,END")
         objwriterf.Close()
 
+        ' GPSS.GTX is kept when any step of the copy failed.
+        If Err.Number <> 0 Then sayerror("Error copying GPSS.GTX to TMP.GTX") : Exit Sub
         System.IO.File.Delete(infile)
         Dim objreaderf As StreamReader
         Dim objwriterg As StreamWriter
@@ -1210,6 +1218,7 @@ Partial Public Class GpsForm
 
         End If
 
+        Err.Clear()
         System.IO.File.Delete(tmpfile)
 
         Dim objReader As StreamReader
@@ -1225,14 +1234,14 @@ Partial Public Class GpsForm
             n += 1
             If n > nchop Then
                 sayerror("Error copying GPSS.GTX to TMP.GTX")
-
+                objReader.Close() : objwriterf.Close()
                 Exit Sub
             End If
             If InStr(tline, "END,END") = 0 Then
                 objwriterf.WriteLine(tline)
                 If Len(tline) = 0 Then
                     sayerror("Error: blank line in GPSS.GTX")
-
+                    objReader.Close() : objwriterf.Close()
                     Exit Sub
                 End If
             Else
@@ -1257,6 +1266,8 @@ Partial Public Class GpsForm
         objwriterf.WriteLine("END,END,END,END,END")
         objwriterf.Close()
 
+        ' GPSS.GTX is kept when any step of the copy failed.
+        If Err.Number <> 0 Then sayerror("Error copying GPSS.GTX to TMP.GTX") : Exit Sub
         System.IO.File.Delete(infile)
         Dim objreaderf As StreamReader
         Dim objwriterg As StreamWriter

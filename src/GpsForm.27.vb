@@ -84,6 +84,7 @@ nextline:
             _gazetteerNames(_gtxCount) = nam
             _gazetteerRefs(_gtxCount) = ref
         End While
+        sfile.Close()
 
         ' see how far in miles to the fixed destination
         displayit("searching " + catnamsel + " ...")
@@ -316,6 +317,7 @@ nextline:
         End If
 
         ' delete TMP.GTX if present
+        Err.Clear()
         File.Delete(_dataPath + "TMP.GTX")
         ' The delete takes two passes. GPSS.GTX is copied to TMP.GTX first and is only deleted
         ' once that copy has finished, so an early Exit Sub in this pass leaves GPSS.GTX
@@ -329,6 +331,7 @@ nextline:
             linectr += 1
             If linectr > mpdim Then
                 SayError("Error copying GPSS.GTX to TMP.GTX")
+                sr1.Close() : sr2.Close()
                 Exit Sub
             End If
 
@@ -339,6 +342,7 @@ nextline:
                 sr2.WriteLine(mys)
                 If Len(mys) = 0 Then
                     SayError("Error: blank line in GPSS.GTX")
+                    sr1.Close() : sr2.Close()
                     Exit Sub
                 End If
             Else
@@ -349,6 +353,8 @@ nextline:
         sr1.Close()
         sr2.WriteLine("END,END,END,END,END")
         sr2.Close()
+        ' GPSS.GTX is kept when any step of the copy failed.
+        If Err.Number <> 0 Then SayError("Error copying GPSS.GTX to TMP.GTX") : Exit Sub
         ' delete the old GPSS.GTX
         File.Delete(_dataPath + "GPSS.GTX")
         ' create new blank GPSS.GTX

@@ -349,6 +349,7 @@ Partial Public Class GpsForm
             Dim tspeed As StreamReader
             tspeed = File.OpenText(_dataPath + "TAVSPEED.TXT")
             sline = tspeed.ReadLine()
+            tspeed.Close()
             ' Val returns 0 for text that does not start with a number, so a bad line gives a
             ' speed of 0, not the default of 60.
             tavspeed = Val(sline)
@@ -367,6 +368,7 @@ Partial Public Class GpsForm
             Dim tspeed As StreamReader
             tspeed = File.OpenText(_dataPath + "PPCEXPT.TXT")
             sline = tspeed.ReadLine()
+            tspeed.Close()
             texplore = Val(sline)
         Else
             texplore = 30
@@ -396,6 +398,7 @@ Partial Public Class GpsForm
             Dim getinbox As String
             tgetinbox = File.OpenText(_dataPath + "GPSSLAST.TXT")
             getinbox = tgetinbox.ReadLine
+            tgetinbox.Close()
             inbox.Text = getinbox
         End If
 
@@ -404,6 +407,7 @@ Partial Public Class GpsForm
             Dim gtlog As StreamReader
             gtlog = File.OpenText(_dataPath + "GPSSLOG.CFG")
             _gpsLogFilter = gtlog.ReadLine
+            gtlog.Close()
         Else
             ' An empty filter is used when GPSSLOG.CFG is absent.
             _gpsLogFilter = ""
@@ -437,6 +441,7 @@ Partial Public Class GpsForm
                     homenamn(il) = Mid(rline, ip, Len(rline) - ip + 1)
                 Next
             End If
+            mhome.Close()
         Else
             nhomes = 0
         End If

@@ -232,6 +232,7 @@ skip1:
                 Dim myFile As StreamReader
                 myFile = File.OpenText(_dataPath & "GPSSLAST.TXT")
                 tline = myFile.ReadLine
+                myFile.Close()
             End If
             zoominto(tline)
             If automapsel > 0 Then

@@ -651,6 +651,7 @@ Partial Public Class GpsForm
         brush = New SolidBrush(Color.Red)
         brush.Color = col
         g.DrawString(t, fon, brush, x, y)
+        g.Dispose() : fon.Dispose() : brush.Dispose()
     End Sub
 
     ''' <summary>

@@ -64,6 +64,7 @@ Partial Public Class GpsForm
                 End If
             Next n
             MapPicture.Image = mapbit
+            g.Dispose() : hmg.Dispose() : bp.Dispose() : wp.Dispose()
         End With
     End Sub
 #End Region
@@ -101,6 +102,7 @@ Partial Public Class GpsForm
                 g.DrawEllipse(wp, CInt(x - d), CInt(y - d), CInt(d * 2), CInt(d * 2))
             Next n
             MapPicture.Image = mapbit
+            g.Dispose() : hmg.Dispose() : bp.Dispose() : wp.Dispose()
         End With
     End Sub
 #End Region
@@ -147,6 +149,7 @@ Partial Public Class GpsForm
             g.DrawLine(wp, CInt(x), CInt(y - 2), CInt(x), CInt(y + 2))
 
             MapPicture.Image = mapbit
+            g.Dispose() : hmg.Dispose() : rp.Dispose() : rfont.Dispose() : rb.Dispose() : wp.Dispose()
         End With
 
     End Sub
@@ -172,6 +175,7 @@ Partial Public Class GpsForm
             g.DrawEllipse(bp, CInt(x - d), CInt(y - d), CInt(d * 2), CInt(d * 2))
             g.DrawEllipse(wp, CInt(x - d), CInt(y - d), CInt(d * 2), CInt(d * 2))
             MapPicture.Image = mapbit
+            g.Dispose() : hmg.Dispose() : bp.Dispose() : wp.Dispose()
         End With
 
     End Sub

@@ -184,13 +184,13 @@ Partial Public Class GpsForm
     ''' while SND_SYNC blocks the calling thread, the UI thread if called from a handler, until the
     ''' sound ends. The result is False when nothing could be played.
     ''' </summary>
-    Public Declare Function PlaySound Lib "coredll.dll" (ByVal filename As String, ByVal hmodule As Long, ByVal dword As Integer) As Boolean
+    Public Declare Function PlaySound Lib "coredll.dll" (ByVal filename As String, ByVal hmodule As IntPtr, ByVal dword As Integer) As Boolean
 
     ''' <summary>
     ''' Synthesises a key press or release as though it came from the keyboard; a Declare inside a
     ''' class with no access modifier is Public.
     ''' </summary>
-    Declare Sub keybd_event Lib "coredll.dll" (ByVal bVK As Byte, ByVal bScan As Byte, ByVal dwFlags As Long, ByVal dwExtraInfo As Long)
+    Declare Sub keybd_event Lib "coredll.dll" (ByVal bVK As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As IntPtr)
     ''' <summary>
     ''' String fields start as Nothing. The &amp; operator and Len treat Nothing like an empty
     ''' string, but calling an instance member such as Length or Trim on one throws
@@ -236,12 +236,12 @@ Partial Public Class GpsForm
 
     Private onmetrica As Integer
     Private climbrate As Single
-    Private Declare Function GetDC Lib "user32" (ByVal hWnd As Long) As Long
+    Private Declare Function GetDC Lib "coredll.dll" (ByVal hWnd As IntPtr) As IntPtr
     ''' <summary>
     ''' dwRop is the raster-operation code that decides how source and destination pixels are
     ''' combined.
     ''' </summary>
-    Private Declare Function BitBlt Lib "coredll.dll" (ByVal hDestDC As Long, ByVal x As Long, ByVal y As Long, ByVal nWidth As Long, ByVal nHeight As Long, ByVal hSrcDC As Long, ByVal xSrc As Long, ByVal ySrc As Long, ByVal dwRop As Long) As Long
+    Private Declare Function BitBlt Lib "coredll.dll" (ByVal hDestDC As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As IntPtr, ByVal xSrc As Integer, ByVal ySrc As Integer, ByVal dwRop As Integer) As Integer
     Private searchtxt As String
     Private _hasNoFixData As Integer
     Private Lmtest As Integer

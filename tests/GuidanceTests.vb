@@ -104,17 +104,14 @@ Public Class GuidanceTests
         Assert.Contains("Straight on", Traced)
         Assert.Equal(2, GetF(f, "nodeneargps"))
         ' The route line from node 2 on to Sampleton, in light green on the map.
-        Dim bmp = CType(GetF(f, "mapbit"), Drawing.Bitmap), green = 0
-        For x = 0 To bmp.Width - 1
-            For y = 0 To bmp.Height - 1
-                If bmp.GetPixel(x, y).ToArgb() = Drawing.Color.LightGreen.ToArgb() Then green += 1
-            Next
-        Next
-        Assert.True(green > 0)
+        Assert.True(Pixels(GetF(f, "mapbit"), Drawing.Color.LightGreen) > 0)
         Drive(f, 51.25886F, -1.26219F, 50)
         Run(f, "monirgi")
         Assert.Contains("At Sampleton bear left for Kingsworth", Said)
         Assert.Contains("Bear left", Traced)
+        ' A node file that is missing is not opened: there are no nodes, and no error.
+        Run(f, "readnodes", 8)
+        Assert.Equal(0, GetF(f, "gotnodes"))
         f.Dispose()
     End Sub
 

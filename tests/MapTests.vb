@@ -89,6 +89,27 @@ Public Class MapTests
             Assert.Equal("Example area", MapName(f))
             Assert.InRange(Pixel(f, "LatLonToPixel", CSng(w(2)), CSng(w(3)))(0), centre - 21, centre + 21)
         Next
+        ' A display pixel turns back into the position it was worked out from.
+        Dim p = Pixel(f, "LatLonToPixel", 51.23F, -1.32F)
+        Dim back() As Object = {p(0), p(1), 0.0F, 0.0F}
+        Run(f, "PixelToLatLon", back)
+        Assert.Equal(51.23F, CSng(back(2)), 3)
+        Assert.Equal(-1.32F, CSng(back(3)), 3)
+        f.Dispose()
+    End Sub
+
+    ' J09: with GPSSNOF.TXT and "$AN.GTX" picked, the sensitive areas are drawn in red, and a
+    ' polygon point far to the north stops nothing.
+    <Fact>
+    Public Sub SensitiveAreasAreDrawnInRed()
+        ResetData()
+        File.WriteAllLines(Path.Combine(ExeDir, "GPSSNOF.TXT"), {"C 511500N0011700W,1,x", "P 511500N0011700W,area,x", "003 511400N0011600W 511600N0011800W 590000N0011700W", "E"})
+        Dim f = StartForm(), answer = BoxCloser()
+        SetF(f, "selfile", "$AN.GTX")
+        Run(f, "plotatc")
+        answer.Dispose()
+        Assert.Equal(0, answer.Tag)
+        Assert.True(Pixels(GetF(f, "mapbit"), Drawing.Color.Red) > 0)
         f.Dispose()
     End Sub
 

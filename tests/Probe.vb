@@ -92,6 +92,29 @@ Public Module Probe
         GetType(Control).GetMethod("OnClick", Flags).Invoke(c, {EventArgs.Empty})
     End Sub
 
+    ' How many pixels of the drawing bitmap have the colour.
+    Public Function Pixels(bmp As Drawing.Bitmap, c As Drawing.Color) As Integer
+        Dim n As Integer = 0
+        For x = 0 To bmp.Width - 1
+            For y = 0 To bmp.Height - 1
+                If bmp.GetPixel(x, y).ToArgb() = c.ToArgb() Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
+    ' A timer that closes each modal box (a MsgBox) as a user would; its Tag counts them.
+    Public Function BoxCloser() As Timer
+        Dim t As New Timer With {.Interval = 300, .Tag = 0}
+        AddHandler t.Tick, Sub()
+                               For Each box In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToArray()
+                                   t.Tag += 1 : box.Close()
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
     ' Presses the form's answer button while askyesno waits on it.
     Public Sub AnswerNext(f As GpsApp.GpsForm, yes As Boolean)
         f.BeginInvoke(New MethodInvoker(Sub() Click(f, If(yes, "YesButton", "NoButton"))))

@@ -168,14 +168,7 @@ Public Class SettingsTests
     Public Sub CopyCheckWarnsAndEndsTheProgram()
         ResetData()
         File.WriteAllText(Data("AA.TMP"), "made for this test" & vbLf)
-        Dim f As New GpsApp.GpsForm(), warnings As Integer = 0
-        Dim answer As New Timer With {.Interval = 300}
-        AddHandler answer.Tick, Sub()
-                                    For Each box In Application.OpenForms.Cast(Of Form).Where(Function(o) o.Modal).ToArray()
-                                        warnings += 1 : box.Close()
-                                    Next
-                                End Sub
-        answer.Start()
+        Dim f As New GpsApp.GpsForm(), answer = BoxCloser()
         f.Show()
         Dim t0 As Date = Now
         Do While Not f.IsDisposed And (Now - t0).TotalSeconds < 60
@@ -183,7 +176,7 @@ Public Class SettingsTests
         Loop
         answer.Dispose()
         File.Delete(Data("AA.TMP"))
-        Assert.Equal(2, warnings)
+        Assert.Equal(2, answer.Tag)
         Assert.True(f.IsDisposed)
         Assert.False(CType(GetF(f, "Timer1"), Timer).Enabled)
     End Sub

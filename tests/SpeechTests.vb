@@ -161,6 +161,13 @@ Public Class SpeechTests
         Assert.Contains(eta, etas)
         Assert.Contains("ETA is " & eta & " in 3 minutes", Said)
         Assert.Contains("In.wav 3.wav minutes.wav", Clips(q))
+        ' The Japanese time is gozen (morning) before noon and gogo after it.
+        SetF(f, "onspeak", 1)
+        Run(f, "sayjaptime", "", "", "09:15")
+        Run(f, "sayjaptime", "", "", "15:15")
+        Dim jp = Clips(Drain(f))
+        Assert.StartsWith("gozen.wav", jp)
+        Assert.Contains(" gogo.wav", jp)
         f.Dispose()
     End Sub
 

@@ -39,4 +39,28 @@ Public Class StartTests
         Assert.True(CType(GetF(f, "ZoomButton"), Windows.Forms.Control).Visible)
         f.Dispose()
     End Sub
+
+    ' The files read at start, and GPSSLAST.TXT read again on the first fix, are closed again:
+    ' each can then be opened with no sharing.
+    <Fact>
+    Public Sub FilesReadAtStartAreClosedAgain()
+        ResetData()
+        Dim files As New Dictionary(Of String, String()) From {
+            {"SKIP22.TXT", {"1"}}, {"TAVSPEED.TXT", {"50"}}, {"PPCEXPT.TXT", {"30"}}, {"GPSSLOG.CFG", {"$GPRMC"}},
+            {"GPSSLAST.TXT", {"51.247000 -1.285000", "12:00:00 01/12/11", "1", "100"}}, {"REFMORE.TXT", {""}},
+            {"TALKUSER.TXT", {"TALKUSER.TXT waw, vel, tod, eta, alt, geo, speak", "1", "1", "1", "1", "1", "1"}}}
+        For Each kv In files
+            File.WriteAllLines(Path.Combine(ExeDir, kv.Key), kv.Value)
+        Next
+        Dim f = StartForm()
+        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_lastGpsTime", Run(f, "seconds"))
+        Run(f, "moniall")
+        Assert.Equal(1, GetF(f, "_gotGpsFixLast"))
+        For Each name In files.Keys.Concat({"ppchomes.txt", CStr(GetF(f, "selfile"))})
+            Using s As New FileStream(Path.Combine(ExeDir, name), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            End Using
+        Next
+        f.Dispose()
+    End Sub
 End Class

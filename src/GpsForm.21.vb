@@ -268,6 +268,7 @@ Partial Public Class GpsForm
         t = "plotting " & catnamsel & " ..."
         Call translate(t, sout)
         Call displayit(sout)
+        Dim oldbit As Bitmap = mapbit
         mapbit = New Bitmap(_dataPath & mapbmp)
         map = Graphics.FromImage(CType(mapbit, Image))
         Dim txt1 As System.IO.StreamReader
@@ -307,6 +308,7 @@ Partial Public Class GpsForm
 5:      txt1.Close()
         map.Dispose() : Pen1.Dispose() : Pen2.Dispose()
         MapPicture.Image = mapbit
+        If oldbit IsNot mapbit Then oldbit.Dispose()
         MapPicture.Refresh()
     End Sub   'Make map
     '-------------------------------------------------------

@@ -16,8 +16,8 @@ Partial Public Class GpsForm
 
 	Sub showtalkmenu()
 		On Error Resume Next
-		Dim foreimage2 As New Bitmap(_dataPath & "BQUIET.BMP")
-		Dim foreimage3 As New Bitmap(_dataPath & "BOKSPEAK.BMP")
+		Static foreimage2 As New Bitmap(_dataPath & "BQUIET.BMP")
+		Static foreimage3 As New Bitmap(_dataPath & "BOKSPEAK.BMP")
 		' Each option button redraws the menu here, so onspeak follows the options at once.
 		If talkwaw + talkvel + talktod + talketa + talkalt + talkgeo = 0 Then onspeak = 0 Else onspeak = 1
 
@@ -42,7 +42,9 @@ Partial Public Class GpsForm
 
 		grafx = Graphics.FromImage(mngra)
 		grafx.Clear(System.Drawing.Color.White)
+		Dim oldmenu As Image = talkmenu.Image
 		talkmenu.Image = mngra
+		If oldmenu IsNot Nothing Then oldmenu.Dispose()
 		talkmenu.Refresh()
 		Me.Refresh()
 

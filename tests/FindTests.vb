@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' J20, J21, J22, J29: categories, nearest places, the menu, more info and typed searches.
+' Categories, nearest places, the menu, more info and typed searches.
 Public Class FindTests
     Private Sub Tap(f As GpsApp.GpsForm, entry As Integer)
         Dim w As Integer = GetF(f, "dwidth")

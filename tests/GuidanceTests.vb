@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' J16 landmarks and roads, J17 speed cameras, J18 route guidance, on the sample trip's path
+' Landmarks and roads, speed cameras and route guidance, on the sample trip's path
 ' (51.247 -1.285 to Sampleton 51.26 -1.26 at heading 50).
 Public Class GuidanceTests
     ' Puts the car at lat lon, moving at 50 km/h with this heading, as the GPS fixes do; the

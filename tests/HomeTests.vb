@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' J23 homes, J24 My places (GPSS.GTX), J37 the geocache import at start.
+' Homes, My places (GPSS.GTX) and the geocache import at start.
 Public Class HomeTests
     Private Function DataFile(name As String) As String
         Return File.ReadAllText(Path.Combine(ExeDir, name))

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' J05-J10, J19: the map catalogue and its choice, zoom, centring modes, vector maps, overlays,
+' The map catalogue and its choice, zoom, centring modes, vector maps, overlays,
 ' a tap on the map and the destination button.
 Public Class MapTests
     Const S As String = "$STATIC$domap$2001$"
@@ -98,7 +98,7 @@ Public Class MapTests
         f.Dispose()
     End Sub
 
-    ' J09: with GPSSNOF.TXT and "$AN.GTX" picked, the sensitive areas are drawn in red, and a
+    ' With GPSSNOF.TXT and "$AN.GTX" picked, the sensitive areas are drawn in red, and a
     ' polygon point far to the north stops nothing.
     <Fact>
     Public Sub SensitiveAreasAreDrawnInRed()

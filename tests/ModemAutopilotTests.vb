@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Drawing
 Imports Xunit
 
-' J34 modem dialling and chase, J36 sailing autopilot. The modem (comm2) and the servos (comm1)
+' Modem dialling and chase, and the sailing autopilot. The modem (comm2) and the servos (comm1)
 ' stay closed here.
 Public Class ModemAutopilotTests
     ' An RMC fix as the GPS would send it (no checksum: accepted unchecked). The first fix after

@@ -3,13 +3,13 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' J03, J04, J25, J26, J35: GPS sentences, the port, recording, trip replay and bearing lines.
+' GPS sentences, the port, recording, trip replay and bearing lines.
 Public Class ReplayTests
     Const Rmc1 = "$GPRMC,120000,A,5115.0000,N,00116.0000,W,20.0,90.0,011211,,*03"
     Const Gga1 = "$GPGGA,120000,5115.0000,N,00116.0000,W,1,07,0.9,120.5,M,47.0,M,,*5E"
     Const Rmc2 = "$GPRMC,120001,A,5115.0000,N,00115.9900,W,20.0,90.0,011211,,*01"
 
-    ' J26 J03: FILE lists the trips and takes the one picked; PLAY feeds it as the GPS would.
+    ' FILE lists the trips and takes the one picked; PLAY feeds it as the GPS would.
     <Fact>
     Public Sub FileAndPlayReplayThePickedTrip()
         ResetData()
@@ -46,7 +46,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J03: GGA gives position, satellites and altitude; an RMC course of 0.00 is taken as missing.
+    ' GGA gives position, satellites and altitude; an RMC course of 0.00 is taken as missing.
     <Fact>
     Public Sub SentencesGiveTheFix()
         ResetData()
@@ -63,7 +63,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J26: RWD pauses and FWD resumes; reverse play steps back line by line; after STOP nothing moves.
+    ' RWD pauses and FWD resumes; reverse play steps back line by line; after STOP nothing moves.
     <Fact>
     Public Sub RewindResumeAndStop()
         ResetData()
@@ -91,7 +91,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J26 J34: a pause keeps the chase that a replayed CHASE line turned on.
+    ' A pause keeps the chase that a replayed CHASE line turned on.
     <Fact>
     Public Sub PauseKeepsTheChase()
         ResetData()
@@ -108,7 +108,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J03 J26: a replay keeps the fix; live data arriving later ends the replay and closes the trip.
+    ' A replay keeps the fix; live data arriving later ends the replay and closes the trip.
     <Fact>
     Public Sub LiveFixEndsAPausedReplay()
         ResetData()
@@ -133,7 +133,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J04: COM opens COM+compars at the comrate baud rate and writes GPSS.COM; COM12 is read back.
+    ' COM opens COM+compars at the comrate baud rate and writes GPSS.COM; COM12 is read back.
     <Fact>
     Public Sub ComOpensThePortAndKeepsItsNumber()
         ResetData()
@@ -154,7 +154,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J25: REC refuses without a fix, records with one, and STOP ends it.
+    ' REC refuses without a fix, records with one, and STOP ends it.
     <Fact>
     Public Sub RecordNeedsAFix()
         ResetData()
@@ -172,7 +172,7 @@ Public Class ReplayTests
         f.Dispose()
     End Sub
 
-    ' J35: a typed bearing and a "%nnn/" trip line each draw a white line from the car.
+    ' A typed bearing and a "%nnn/" trip line each draw a white line from the car.
     <Fact>
     Public Sub BearingsDrawLines()
         ResetData()

@@ -2,8 +2,7 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Xunit
 
-' J28 units, language, dials; J30 position entry; J31 maintenance; J32 help; J33 registration;
-' J38 saving on exit.
+' Units, language, dials; position entry; maintenance; help; registration; saving on exit.
 Public Class SettingsTests
     Private Function Data(name As String) As String
         Return Path.Combine(ExeDir, name)

@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
-' J11-J15, J27, J39: each announcement as the text shown in saytxt and the clips it queues.
+' Each announcement as the text shown in saytxt and the clips it queues.
 Public Class SpeechTests
     ' One Timer1 tick, with the given announcement timer (or timers) a minute old.
     Private Sub Tick(f As GpsApp.GpsForm, ParamArray timers() As String)

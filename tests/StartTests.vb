@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-' J01, J02: start-up from the data folder, and the screens that bmenu steps through.
+' Start-up from the data folder, and the screens that bmenu steps through.
 Public Class StartTests
     <Fact>
     Public Sub StartReadsTheDataFolderBesideTheExe()

@@ -56,11 +56,11 @@ Partial Public Class GpsForm
         ' A negative heading draws no arrow. 0 points up and angles grow clockwise; r turns
         ' degrees into radians and the heading is cut to whole degrees. The black line reaches aa
         ' and the white one 0.9*aa, so the black tip shows.
-        If _altHeading >= 0 Then
+        If hdgx >= 0 Then
             Dim rr As Single
             rr = aa * 0.9
             Dim tt As Single
-            tt = Int(_altHeading)
+            tt = Int(hdgx)
             Dim r As Single
             r = 0.0174533
             Dim xx, yy As Single
@@ -200,8 +200,8 @@ Partial Public Class GpsForm
         r = File.OpenText(a)
         ' The first line is the number of squares, filled from index 1. Each later line gives
         ' letters, then x and y, both multiplied by 100.
-        PointCount = r.ReadLine
-        For k = 1 To PointCount
+        SquareCount = r.ReadLine
+        For k = 1 To SquareCount
             w = r.ReadLine
             SquareLetters(k) = Mid(w, 1, 2)
             j = 1
@@ -240,9 +240,9 @@ Partial Public Class GpsForm
             Exit Sub
         End If
 
-        _gpsFixCount = 0
+        _gotGpsData = 0
         _lastGpsTime = seconds()
-        _gotGpsFixLast = 0
+        _gotGpsDataLast = 0
         gpsfindon = 1
 
         ' The search starts from COM1 at 4800,N,8,1.

@@ -180,7 +180,7 @@ Partial Public Class GpsForm
 
         On Error Resume Next
 
-        Dim ts, lst, tile, Text As String
+        Dim ts, lst, tile, radiustxt As String
         Dim i, tlim, nseg, n As Integer
         Dim tlat, tlon, rval, plat1, xdsp, xdsp1, ydsp1, ydsp As Single
         Dim pr As Graphics
@@ -191,7 +191,7 @@ Partial Public Class GpsForm
 
         ' Sensitive areas are drawn only when no-fix data exists and "$AN.GTX" is selected. They
         ' are drawn into mapbit itself.
-        If _hasNoFixData > 0 And selfile = "$AN.GTX" Then
+        If _hasSensitiveAreaFile > 0 And selfile = "$AN.GTX" Then
             pr = Graphics.FromImage(mapbit)
             pen1 = New Pen(Color.Red, 1)
             atcsr = File.OpenText(_dataPath & "GPSSNOF.TXT")
@@ -208,7 +208,7 @@ Partial Public Class GpsForm
                 If lst = "E" Then GoTo eofix
                 i = 3
                 getstr(line, i, tile)
-                getstr(line, i, Text)
+                getstr(line, i, radiustxt)
 
                 ts = Mid(line, i, Len(line) - i + 1)
                 ' A "P" record keeps its points on the following line, so that line is read here
@@ -222,7 +222,7 @@ Partial Public Class GpsForm
                             If tlon <= maplon2 Then
                                 mapll2xdyd(tlat, tlon, xdsp, ydsp)
                                 If lst = "C" Then
-                                    rval = CSng(Text)
+                                    rval = CSng(radiustxt)
                                     rval = rval * _kmToDisplayUnits
                                     mapll2xdyd(tlat, tlon, xdsp1, ydsp1)
                                     ' A "C" record is a circle whose radius in km comes from the
@@ -401,7 +401,7 @@ eofix:
         Dim bmp, bmp1 As Bitmap
 
         ' A replay stands in for the GPS fix, without the "receiving" announcement that ends it.
-        If playon > 0 And playspeed <> 0 Then _gpsFixCount = 1 : _gotGpsFixLast = 1 : _lastGpsTime = seconds()
+        If playon > 0 And playspeed <> 0 Then _gotGpsData = 1 : _gotGpsDataLast = 1 : _lastGpsTime = seconds()
         If playspeed < 0 And playon > 0 Then
             ' Reverse playback stops when it reaches the start of the file and resets the record
             ' button image.
@@ -652,7 +652,7 @@ eofix:
                 ' example "RMC" in "$GPRMC".
                 ts = Mid(nmea, 4, 3)
                 If ts = "RMC" Or ts = "GGA" Then
-                    _gpsFixCount = 1
+                    _gotGpsData = 1
                     _lastGpsTime = seconds()
                     ' During playback the replayed file owns the position, so live fixes are
                     ' ignored, though they can still be recorded.

@@ -2,13 +2,13 @@ Partial Public Class GpsForm
     Inherits System.Windows.Forms.Form
 
     Dim _cycleFlag As Integer
-    Dim _findStep As Integer
-    Dim _originName As String
+    Dim _gpsFindStep As Integer
+    Dim _lastFixStatus As String
     Dim _lastWidthPixels As Integer
-    Dim _baseLevel As Single
-    Dim _burstCoef As Single
-    Dim _batchIndex As Integer
-    Dim _bearingRate, _bulkLimit, _blendAmount, _biasValue, _boostGain, _buoyancy, _bowAngle As Single
+    Dim _lastSlowPassTime As Single
+    Dim _lastMoniallTime As Single
+    Dim _lastDay As Integer
+    Dim _prevLatGps, _prevLonGps, _prevOwnHeading, _prevAltFt, _prevLatX, _prevLonX, _lastInstruTime As Single
 
     Sub moniall()
         ' long monitoring loop calls all other regularly called subs
@@ -31,9 +31,9 @@ Partial Public Class GpsForm
         cenmap = 0
         ' cenmap is set at most once every 3 seconds and throttles the resize, auto-map and
         ' port-search work below.
-        If tafter(_baseLevel) >= 3 Then
+        If tafter(_lastSlowPassTime) >= 3 Then
             cenmap = 1
-            _baseLevel = seconds()
+            _lastSlowPassTime = seconds()
         End If
 
         If autopon > 0 Then
@@ -42,18 +42,18 @@ Partial Public Class GpsForm
 
         If ninq = 0 Then qpin = 1
         hasbeenoff = 0
-        ' _burstCoef holds the time of the previous pass. A gap of more than 180 seconds is taken
+        ' _lastMoniallTime holds the time of the previous pass. A gap of more than 180 seconds is taken
         ' as the unit having been off, so power-on time and satellite count are reset. It must be
         ' read here before it is overwritten below.
-        If _burstCoef > 0 Then
-            If tafter(_burstCoef) > 180 Then
+        If _lastMoniallTime > 0 Then
+            If tafter(_lastMoniallTime) > 180 Then
                 hasbeenoff = 1
                 tpoweron = seconds()
                 nsats = 0
             End If
         End If
 
-        _burstCoef = seconds()
+        _lastMoniallTime = seconds()
         If cenmap > 0 And hasbeenoff > 0 Then
             If tafter(tkeyboard) > 10 Then
                 If seconds() >= 120 Then
@@ -77,8 +77,8 @@ Partial Public Class GpsForm
         Dim delta As Single
 
         'ccheck for date change:
-        If Now.Day <> _batchIndex Then
-            _batchIndex = Now.Day
+        If Now.Day <> _lastDay Then
+            _lastDay = Now.Day
             dmodewas = dmode
             allbutsoff()
             _expertYesCount = 0
@@ -92,10 +92,10 @@ Partial Public Class GpsForm
         ' zerolatlon is set when GPS position, explore position, altitude or heading differ from
         ' the values kept from the last pass. Most redraw and speech work below runs only then.
         zerolatlon = 0
-        If (latgps <> _bearingRate Or longps <> _bulkLimit) Then _bearingRate = latgps : _bulkLimit = longps : zerolatlon = 1
-        If (latx <> _boostGain Or lonx <> _buoyancy) Then _boostGain = latx : _buoyancy = lonx : zerolatlon = 1
-        If altft <> _biasValue Then _biasValue = altft : zerolatlon = 1
-        If _ownHeading <> _blendAmount Then _blendAmount = _ownHeading : zerolatlon = 1
+        If (latgps <> _prevLatGps Or longps <> _prevLonGps) Then _prevLatGps = latgps : _prevLonGps = longps : zerolatlon = 1
+        If (latx <> _prevLatX Or lonx <> _prevLonX) Then _prevLatX = latx : _prevLonX = lonx : zerolatlon = 1
+        If altft <> _prevAltFt Then _prevAltFt = altft : zerolatlon = 1
+        If _ownHeading <> _prevOwnHeading Then _prevOwnHeading = _ownHeading : zerolatlon = 1
 
         If cenmap > 0 Then
             newdwidth = Me.Width
@@ -167,8 +167,8 @@ Partial Public Class GpsForm
             caldisdirdes()
 
             ' The instrument panel is redrawn at most once a second.
-            If tafter(_bowAngle) >= 1 Then
-                _bowAngle = secs
+            If tafter(_lastInstruTime) >= 1 Then
+                _lastInstruTime = secs
                 If instru.Visible = True Then
                     moninstru()
                     drawinstru()
@@ -216,7 +216,7 @@ Partial Public Class GpsForm
         If tafter(_lastGpsTime) > 60 And hasbeenoff = 0 Then
             ' start-up at turn on - just open the port and hope it works later....
             startingup = 0
-            _gpsFixCount = 0
+            _gotGpsData = 0
 
             ' come to enough GPS data or enough wait, set startingup to 0
             ' - we are done startup mode
@@ -225,11 +225,11 @@ Partial Public Class GpsForm
 
 
         ' This runs only when the fix count has changed since the last pass.
-        If _gpsFixCount <> _gotGpsFixLast And hasbeenoff = 0 Then
-            _gotGpsFixLast = _gpsFixCount
+        If _gotGpsData <> _gotGpsDataLast And hasbeenoff = 0 Then
+            _gotGpsDataLast = _gotGpsData
 
 
-            If _gpsFixCount > 0 Then
+            If _gotGpsData > 0 Then
                 startingup = 0
                 text4 = "I am receiving GPS data ! :-)"
                 w75 = "GOTGPS.WAV"
@@ -305,7 +305,7 @@ Partial Public Class GpsForm
             d2 = CSng(dy / 111.05 / Math.Cos(latgps * 0.017453277F))
             dy = CSng(d1 / 111.05)
 
-            _gpsLatitude = latgps + dy
+            latgpsp = latgps + dy
             longpsp = longps + d2
         End If
 
@@ -336,13 +336,13 @@ Partial Public Class GpsForm
                     dx7 = latgps : dx8 = longps
                 Else : dx7 = latx : dx8 = lonx
                 End If
-                If _utmFormat = 0 Then
+                If _positionFormat = 0 Then
                     ll2txt15(dx7, dx8, postxt)
                 End If
-                If _utmFormat = 3 Then
+                If _positionFormat = 3 Then
                     FormatLatLonText(dx7, dx8, postxt)
                 End If
-                If _utmFormat = 1 Then latlon2g(dx7, dx8, postxt)
+                If _positionFormat = 1 Then latlon2g(dx7, dx8, postxt)
                 If _ownHeading < 0 Then
                     w75 = "???"
                 Else : w75 = CStr(Int(_ownHeading))
@@ -524,11 +524,11 @@ Partial Public Class GpsForm
 
             If gpsfindon > 0 Then
                 ' The port search steps only on every 4th throttled pass, about every 12 seconds.
-                _findStep = _findStep + 1
-                If _findStep > 3 Then _findStep = 0
+                _gpsFindStep = _gpsFindStep + 1
+                If _gpsFindStep > 3 Then _gpsFindStep = 0
 
-                If _findStep = 0 Then
-                    If _gpsFixCount = 0 Then
+                If _gpsFindStep = 0 Then
+                    If _gotGpsData = 0 Then
                         del2 = compars.Text
                         ny = CInt(del2)
                         ' Ports 1 to 40 are tried in turn. After port 40 the search wraps to port
@@ -573,7 +573,7 @@ Partial Public Class GpsForm
         End If
         ' The indicator is green when tavlast is "A", yellow with any other fix status, and red
         ' with no fix.
-        If _gpsFixCount > 0 Then
+        If _gotGpsData > 0 Then
             If tavlast = "A" Then
                 dobusy(Color.LightGreen, "?")
             Else : dobusy(Color.Yellow, "?")
@@ -581,8 +581,8 @@ Partial Public Class GpsForm
         Else : dobusy(Color.Red, "?")
         End If
 
-        If tavlast <> _originName Then
-            _originName = tavlast
+        If tavlast <> _lastFixStatus Then
+            _lastFixStatus = tavlast
             If instru.Visible = True Then drawinstru()
         End If
 

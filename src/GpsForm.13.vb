@@ -2,9 +2,9 @@ Partial Public Class GpsForm
     Inherits System.Windows.Forms.Form
 
     Dim _lastClimbTime As Single
-    Dim _crossTrack As Single
+    Dim _lastClimbAltFt As Single
     Dim _lastCheckTime As Single
-    Dim _azimuthValue As Single
+    Dim _lastWaypointCheckTime As Single
 
     ''' <summary>
     ''' At most every 10 s this reports distance and bearing; every 15 s it checks waypoints; every
@@ -40,7 +40,7 @@ Partial Public Class GpsForm
             _lastCheckTime = seconds()
         End If
         monicom1()
-        If _gpsFixCount = 0 Then
+        If _gotGpsData = 0 Then
             clrshowsay()
             displayit("I'm not receiving any GPS data :-(")
             sound("NOTGPS.WAV")
@@ -103,14 +103,14 @@ Partial Public Class GpsForm
         If m < 10 Then 'arrived destination, no return ship required
         Else
 
-            If tafter(_azimuthValue) < 15 Then Exit Sub
-            _azimuthValue = seconds()
+            If tafter(_lastWaypointCheckTime) < 15 Then Exit Sub
+            _lastWaypointCheckTime = seconds()
         End If
         ' Reloads the state saved by saveautop, replacing the in-memory values. Nothing changes if
         ' AUTOPDAT.TXT is missing.
         Call readautop()
 
-        Dim wt1, May As Single
+        Dim wt1, vanescale As Single
         Dim untw As String
 
         If System.IO.File.Exists(_dataPath & "AUTOP.TXT") Then
@@ -194,7 +194,7 @@ Partial Public Class GpsForm
             ' These five settings follow the waypoint lines. If the count on line two does not
             ' match the number of waypoint lines, every setting below is read from the wrong line.
             wt1 = CSng(myfile.ReadLine) 'autoperror in degrees
-            May = CSng(myfile.ReadLine) 'lead variation to correct vane autperror
+            vanescale = CSng(myfile.ReadLine) 'lead variation to correct vane autperror
             ' Minutes become seconds to match tafter, so 5 becomes 300.
             tdautop = CDbl(myfile.ReadLine) * 60   'delta time in minutes before new course and update vane
             tdtide = CDbl(myfile.ReadLine) * 60 'time in minutes to evaluate tide  
@@ -364,13 +364,13 @@ Partial Public Class GpsForm
             bautop = bwind - vautop
         End If
         If autoptide = 1 Then bautop = 180
-        ' Maps the vane angle to servo steps 0 to 126, with 64 as centre; May sets the scale and
-        ' must not be zero. Example: May 180 and vautop 90 give 64 - 63 = 1; vautop -45 gives 96.
-        ivane = CInt(64 - vautop * 126 / Math.Abs(May))
+        ' Maps the vane angle to servo steps 0 to 126, with 64 as centre; vanescale sets the scale and
+        ' must not be zero. Example: vanescale 180 and vautop 90 give 64 - 63 = 1; vautop -45 gives 96.
+        ivane = CInt(64 - vautop * 126 / Math.Abs(vanescale))
         If ivane < 0 Then ivane = 0
         If ivane > 126 Then ivane = 126
-        ' Without a destination, or without the scale that AUTOP.TXT gives May, the vane is centred.
-        If destion = 0 Or May = 0 Then ivane = 64
+        ' Without a destination, or without the scale that AUTOP.TXT gives vanescale, the vane is centred.
+        If destion = 0 Or vanescale = 0 Then ivane = 64
         If destion = 0 Then vautop = 0
         ' The port is reopened before every servo write, and the two sleeps block the calling
         ' thread for about two seconds.
@@ -580,7 +580,7 @@ Partial Public Class GpsForm
     Public Sub stopxmode()
         On Error Resume Next
         xmode = 0
-        _altHeading = -1
+        hdgx = -1
         curpos.Visible = False
         automap1()
         autopan1()
@@ -591,7 +591,7 @@ Partial Public Class GpsForm
         End If
     End Sub
     ''' <summary>
-    ''' Runs at most every 10 s, and the first call only records a baseline; _crossTrack holds the
+    ''' Runs at most every 10 s, and the first call only records a baseline; _lastClimbAltFt holds the
     ''' previous altitude in feet. Example: 1000 to 1200 ft over 20 s gives 200 / 0.333 = 600
     ''' ft/min.
     ''' </summary>
@@ -604,10 +604,10 @@ Partial Public Class GpsForm
         If _lastClimbTime > 0 Then
             Dim elapsedMin As Single
             elapsedMin = tafter(_lastClimbTime) / 60 'time elapsed after last measure
-            climbrate = Int((altft - _crossTrack) / elapsedMin) 'feet per minute
+            climbrate = Int((altft - _lastClimbAltFt) / elapsedMin) 'feet per minute
         End If
         _lastClimbTime = seconds()
-        _crossTrack = altft
+        _lastClimbAltFt = altft
     End Sub
     Public Sub sayalt()
         On Error Resume Next

@@ -22,7 +22,7 @@ Partial Public Class GpsForm
             lon = longps
             d3 = speed
         Else
-            hdg = _altHeading
+            hdg = hdgx
             lat = latx
             lon = lonx
             d3 = speedx
@@ -152,7 +152,7 @@ Partial Public Class GpsForm
         ' If no road point matches, road keeps its old value, so nothing is announced again.
         If road <> lastroad Then
             lastroad = road
-            _interpolation = seconds()
+            _roadChangeTime = seconds()
             Call xroad(road, roadcode, code, roadname, nn)
             wavName = "#"
             ' Builds a clip name from the road: "#", then the road upper-cased without spaces or
@@ -193,7 +193,7 @@ Partial Public Class GpsForm
             showsay()
         End If
 
-        t1 = tafter(_interpolation)
+        t1 = tafter(_roadChangeTime)
         If Len(road) > 0 Then
             ' After 60 seconds on one road at speed above 5, the road is forgotten, so the next
             ' match is announced again.
@@ -245,7 +245,7 @@ Partial Public Class GpsForm
                     lgref = gref(n1)
                     Call clrshowsay()
                     For i1 = 1 To ncc
-                        If _countryCodes(i1) = catCode Then catName = ccname(i1)
+                        If _categoryCodes(i1) = catCode Then catName = ccname(i1)
                     Next
                     Call addshowsay(catName)
                     If r2 <> "" Then
@@ -307,7 +307,7 @@ Partial Public Class GpsForm
 				ncc = ncc + 1
 				r = oRead.ReadLine()
 				i = 1
-				Call getstr(r, i, _countryCodes(ncc))
+				Call getstr(r, i, _categoryCodes(ncc))
 				ccname(ncc) = Mid(r, i, Len(r) - i + 1)
 			Loop 
 			oRead.Close()
@@ -469,7 +469,7 @@ Partial Public Class GpsForm
         Call loadrgi()
 
         If xmode = 0 Then
-            latd = _gpsLatitude
+            latd = latgpsp
             lond = longpsp
             hdg = _ownHeading
             latp = latgps
@@ -477,7 +477,7 @@ Partial Public Class GpsForm
         Else
             latd = latx
             lond = lonx
-            hdg = _altHeading
+            hdg = hdgx
             latp = latx
             lonp = lonx
         End If
@@ -486,8 +486,8 @@ Partial Public Class GpsForm
         End If
         'monitor proximity to nodes. set nodeneargps
 
-        If tafter(_clipPadding) > 5 Then
-            _clipPadding = seconds()
+        If tafter(_lastNodeScanTime) > 5 Then
+            _lastNodeScanTime = seconds()
             minnode = 999999
             For i2 = 1 To nnodes
                 Call lllltorb(latp, lonp, latnode(i2), lonnode(i2), dist2, alth)
@@ -499,8 +499,8 @@ Partial Public Class GpsForm
         End If
 
         ' The map is redrawn only when the nearest node changes.
-        If nodeneargps <> _elapsedTicks Then
-            _elapsedTicks = nodeneargps
+        If nodeneargps <> _lastNearestNode Then
+            _lastNearestNode = nodeneargps
             forcemaprefresh()
         End If
 
@@ -531,11 +531,11 @@ Partial Public Class GpsForm
         If rgdon > 0 Then
             If i2 > 0 Then
                 Call ll2txt15(latrgi(i2), lonrgi(i2), r2)
-                If r2 <> _captionText Then
-                    ' _rgiDistances is compared against lllltorb distance times 1000. The
-                    ' _captionText check stops the same sign from being shown twice in a row.
-                    If dist2 * 1000 < _rgiDistances(i2) Then
-                        _captionText = r2
+                If r2 <> _lastRgiPointText Then
+                    ' _rgiTriggerDistances is compared against lllltorb distance times 1000. The
+                    ' _lastRgiPointText check stops the same sign from being shown twice in a row.
+                    If dist2 * 1000 < _rgiTriggerDistances(i2) Then
+                        _lastRgiPointText = r2
                         saytxt.Top = dheight - bsize - saytxt.Height
                         drawsign(bmprgi(i2))
                         Call sayanddisp(_rgiTexts(i2), _rgiWavFiles(i2))
@@ -596,8 +596,8 @@ Partial Public Class GpsForm
                 getstr(t, r, f) : _rgiHeadings(_rgiCount) = Val(f)
                 getstr(t, r, f) : hthrgi(_rgiCount) = htrgi
                 If Len(f) > 0 Then hthrgi(_rgiCount) = Val(f)
-                getstr(t, r, f) : _rgiDistances(_rgiCount) = rthrgi
-                If Len(f) > 0 Then _rgiDistances(_rgiCount) = Val(f)
+                getstr(t, r, f) : _rgiTriggerDistances(_rgiCount) = rthrgi
+                If Len(f) > 0 Then _rgiTriggerDistances(_rgiCount) = Val(f)
                 getstr(t, r, f) : _rgiWavFiles(_rgiCount) = f
                 getstr(t, r, f) : bmprgi(_rgiCount) = f
                 _rgiTexts(_rgiCount) = Mid(t, r)
@@ -623,8 +623,8 @@ Partial Public Class GpsForm
         Else
             gotnodes = 0
         End If
-        If r <> _lastLabel And gotnodes = 1 Then
-            _lastLabel = r
+        If r <> _lastNodesFile And gotnodes = 1 Then
+            _lastNodesFile = r
             Dim fi As New System.IO.FileInfo(_dataPath & r)
             Dim fs As System.IO.FileStream = fi.OpenRead
             Dim br As New System.IO.BinaryReader(fs)
@@ -751,10 +751,10 @@ Partial Public Class GpsForm
         On Error Resume Next
         ' Movement is the sum of latitude and longitude change. noroads resets once this exceeds
         ' 0.01 since the last saved point.
-        _distanceDelta = Math.Abs(latpos - _rateValue) + Math.Abs(lonpos - _altitudeOffset)
+        _distanceDelta = Math.Abs(latpos - _noRoadsLatitude) + Math.Abs(lonpos - _noRoadsLongitude)
         If _distanceDelta > 0.01 Then
-            _rateValue = latpos
-            _altitudeOffset = lonpos
+            _noRoadsLatitude = latpos
+            _noRoadsLongitude = lonpos
             noroads = 0
         End If
     End Sub

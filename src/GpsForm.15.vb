@@ -23,7 +23,7 @@ Partial Public Class GpsForm
         If xmode = 0 Then
             speedkmhl = speed : latown = latgps : lonown = longps : ownhdg = _lastOwnHeading : dur = 15.0
         Else
-            speedkmhl = speedx : latown = latx : lonown = lonx : ownhdg = _altHeading : dur = 2.0
+            speedkmhl = speedx : latown = latx : lonown = lonx : ownhdg = hdgx : dur = 2.0
         End If
 
         ' Between rescans the camera found last time is still the one checked below.

@@ -27,12 +27,12 @@ Partial Public Class GpsForm
         End If
 
         If dmode = 14 Then
-            ZoomButton.Visible = True
-            CancelButton.Visible = True
+            ZoomOutButton.Visible = True
+            ZoomInButton.Visible = True
             bhomeg.Visible = True
             buthome.Visible = True
             butcat.Visible = True
-            QuitButton.Visible = True
+            TalkMenuButton.Visible = True
             bbusy.Visible = True
         End If 'if
         If dmode = 11 Or dmode = 12 Then
@@ -61,11 +61,11 @@ Partial Public Class GpsForm
             End If
         End If 'if
         If dmode = 1 Then 'places screen
-            ZoomButton.Visible = True
-            CancelButton.Visible = True
+            ZoomOutButton.Visible = True
+            ZoomInButton.Visible = True
             buthome.Visible = True
-            QuitButton.Visible = True
-            DirectionsButton.Visible = True
+            TalkMenuButton.Visible = True
+            DestinationButton.Visible = True
             butsearch.Visible = True
             butcat.Visible = True
 
@@ -147,14 +147,14 @@ Partial Public Class GpsForm
             LatLonButton.Visible = True
 
 
-            UsButton.Visible = True
-            OkButton.Visible = True
+            PlatformButton.Visible = True
+            MinimizeBoxButton.Visible = True
             comcmd.Visible = True
             comcmd2.Visible = True
             resetcmd.Visible = True
 
             apwindt.Visible = True
-            ApplyButton.Visible = True
+            AutopilotButton.Visible = True
 
             compars.Visible = True
             compars2.Visible = True
@@ -177,7 +177,7 @@ Partial Public Class GpsForm
             butdials.Visible = True
             brecordi.Visible = True
             bbusy.Visible = True
-            QuitButton.Visible = True
+            TalkMenuButton.Visible = True
             bbusy.Height = bsize
             bbusy.Top = dheight - bsize
             bbusy.Text = "?"
@@ -202,7 +202,7 @@ Partial Public Class GpsForm
         If dmode = 8 Then 'places(alt)
             bbusy.Width = 16 * _vgaFactor
             buthome.Visible = True
-            QuitButton.Visible = True
+            TalkMenuButton.Visible = True
             bbusy.Visible = True
             butsearch.Visible = True
             butcat.Visible = True
@@ -217,8 +217,8 @@ Partial Public Class GpsForm
             BMAPDES.Visible = True
             BMAPFIND.Visible = True
 
-            ZoomButton.Visible = True
-            CancelButton.Visible = True
+            ZoomOutButton.Visible = True
+            ZoomInButton.Visible = True
             bbusy.Height = bsize
             bbusy.Width = 16 * _vgaFactor
             bbusy.Top = dheight - bsize
@@ -248,13 +248,13 @@ Partial Public Class GpsForm
         layout()
         If dwidth > dheight Then
             If dmode = 1 Or dmode = 2 Or dmode = 7 Or dmode = 9 Then 'places and recording
-                QuitButton.Visible = True
+                TalkMenuButton.Visible = True
                 butdials.Visible = True
             End If
 
             If dmode = 5 Then
                 buthome.Visible = True
-                DirectionsButton.Visible = True
+                DestinationButton.Visible = True
             End If
             ' In landscape bbusy becomes a bsize square in every mode, replacing the sizes set in
             ' the branches above.
@@ -326,15 +326,15 @@ Partial Public Class GpsForm
         gps2myplacesnam.Visible = False
         LatLonButton.Visible = False
 
-        UsButton.Visible = False
-        OkButton.Visible = False
+        PlatformButton.Visible = False
+        MinimizeBoxButton.Visible = False
         comcmd.Visible = False
         comcmd2.Visible = False
         resetcmd.Visible = False
 
         apwindt.Visible = False
 
-        ApplyButton.Visible = False
+        AutopilotButton.Visible = False
 
         compars.Visible = False
         compars2.Visible = False
@@ -344,10 +344,10 @@ Partial Public Class GpsForm
         butmypg.Visible = False
         butmypd.Visible = False
         butmyph.Visible = False
-        ZoomButton.Visible = False
-        CancelButton.Visible = False
-        QuitButton.Visible = False
-        DirectionsButton.Visible = False
+        ZoomOutButton.Visible = False
+        ZoomInButton.Visible = False
+        TalkMenuButton.Visible = False
+        DestinationButton.Visible = False
         butsearch.Visible = False
         butcat.Visible = False
         bbusy.Visible = False
@@ -380,11 +380,11 @@ Partial Public Class GpsForm
         ' showorhide.
         trace.Visible = False
         If dmodewas = 14 Then
-            ZoomButton.Visible = False
-            CancelButton.Visible = False
+            ZoomOutButton.Visible = False
+            ZoomInButton.Visible = False
             bhomeg.Visible = False
             buthome.Visible = False
-            QuitButton.Visible = False
+            TalkMenuButton.Visible = False
             butcat.Visible = False
         End If
         If dmodewas = 11 Or dmodewas = 12 Then
@@ -397,11 +397,11 @@ Partial Public Class GpsForm
             bbusy.Visible = False
         End If 'if
         If dmodewas = 1 Then 'places screen
-            ZoomButton.Visible = False
-            CancelButton.Visible = False
+            ZoomOutButton.Visible = False
+            ZoomInButton.Visible = False
             buthome.Visible = False
-            QuitButton.Visible = False
-            DirectionsButton.Visible = False
+            TalkMenuButton.Visible = False
+            DestinationButton.Visible = False
             butsearch.Visible = False
             butcat.Visible = False
         End If 'if
@@ -440,15 +440,15 @@ Partial Public Class GpsForm
             poscmd.Visible = False
             LatLonButton.Visible = False
 
-            UsButton.Visible = False
-            OkButton.Visible = False
+            PlatformButton.Visible = False
+            MinimizeBoxButton.Visible = False
             comcmd.Visible = False
             comcmd2.Visible = False
             resetcmd.Visible = False
 
             apwindt.Visible = False
 
-            ApplyButton.Visible = False
+            AutopilotButton.Visible = False
 
             compars.Visible = False
             compars2.Visible = False
@@ -461,7 +461,7 @@ Partial Public Class GpsForm
             butdials.Visible = False
             brecordi.Visible = False
 
-            QuitButton.Visible = False
+            TalkMenuButton.Visible = False
         End If 'if
 
         If dmodewas = 7 Then ' places
@@ -477,7 +477,7 @@ Partial Public Class GpsForm
 
         If dmodewas = 8 Then 'places (alt)
             buthome.Visible = False
-            QuitButton.Visible = False
+            TalkMenuButton.Visible = False
             butsearch.Visible = False
 
             butcat.Visible = False
@@ -488,8 +488,8 @@ Partial Public Class GpsForm
             BMAPDES.Visible = False
             BMAPFIND.Visible = False
 
-            ZoomButton.Visible = False
-            CancelButton.Visible = False
+            ZoomOutButton.Visible = False
+            ZoomInButton.Visible = False
             mapmodeptr.Visible = False
             zoomptr.Visible = False
 
@@ -502,12 +502,12 @@ Partial Public Class GpsForm
         ' mode groups.
         If dwidth > dheight Then
             If dmodewas = 1 Or dmodewas = 2 Or dmodewas = 7 Or dmodewas = 9 Then
-                QuitButton.Visible = False
+                TalkMenuButton.Visible = False
                 butdials.Visible = False
             End If
             If dmodewas = 5 Then
                 buthome.Visible = False
-                DirectionsButton.Visible = False
+                DestinationButton.Visible = False
             End If
 
         End If
@@ -557,7 +557,7 @@ Partial Public Class GpsForm
                 destion = 0
                 desti.Visible = False
                 Dim dof As New Bitmap(_dataPath & "DESTIOFF.BMP")
-                DirectionsButton.Image = dof
+                DestinationButton.Image = dof
             Else
                 destion = 1
                 g2latlon(gdest, latdest, londest)
@@ -568,7 +568,7 @@ Partial Public Class GpsForm
                 namfind = namdest
 
                 Dim don As New Bitmap(_dataPath & "DESTION.BMP")
-                DirectionsButton.Image = don
+                DestinationButton.Image = don
             End If 'if namdest = null
 
             desti.Refresh()
@@ -642,11 +642,11 @@ Partial Public Class GpsForm
         s = New Bitmap(_dataPath & "BQUIET.BMP")
         s2 = New Bitmap(_dataPath & "BOKSPEAK.BMP")
         If onspeak = 0 Then
-            QuitButton.Image = s
+            TalkMenuButton.Image = s
         Else
-            QuitButton.Image = s2
+            TalkMenuButton.Image = s2
         End If
-        QuitButton.Refresh()
+        TalkMenuButton.Refresh()
         Exit Sub
     End Sub
     ''' <summary>

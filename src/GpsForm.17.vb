@@ -25,22 +25,22 @@ Partial Public Class GpsForm
         bhome5.Left = bhome1.Left + bsize * 4
         bhome6.Left = bhome1.Left + bsize * 5
 
-        ZoomButton.Top = a
+        ZoomOutButton.Top = a
         ' Right-aligned buttons start two widths from the edge; layout2 puts bmenu in the
         ' rightmost slot.
-        ZoomButton.Left = dwidth - bsize * 2
-        CancelButton.Top = a
-        CancelButton.Left = dwidth - bsize * 3
+        ZoomOutButton.Left = dwidth - bsize * 2
+        ZoomInButton.Top = a
+        ZoomInButton.Left = dwidth - bsize * 3
         buthome.Top = a
         buthome.Left = dwidth - bsize * 4
-        DirectionsButton.Top = a
-        DirectionsButton.Left = dwidth - bsize * 5
+        DestinationButton.Top = a
+        DestinationButton.Left = dwidth - bsize * 5
         butsearch.Top = a
         butsearch.Left = dwidth - bsize * 6
         butcat.Top = a
         butcat.Left = dwidth - bsize * 7
         BMAPFIND.Top = a
-        ' Several buttons share a slot, e.g. BMAPFIND, buthome and QuitButton at four widths from
+        ' Several buttons share a slot, e.g. BMAPFIND, buthome and TalkMenuButton at four widths from
         ' the right; which one shows is not decided here.
         BMAPFIND.Left = dwidth - bsize * 4
         BMAPDES.Top = a
@@ -50,9 +50,9 @@ Partial Public Class GpsForm
         MapGpsButton.Top = a
         MapGpsButton.Left = dwidth - bsize * 7
 
-        QuitButton.Top = a
-        QuitButton.Left = dwidth - bsize * 4
-        If dmode = 5 Then QuitButton.Left = dwidth - bsize * 7
+        TalkMenuButton.Top = a
+        TalkMenuButton.Left = dwidth - bsize * 4
+        If dmode = 5 Then TalkMenuButton.Left = dwidth - bsize * 7
 
 
         bbusy.Left = 0
@@ -74,8 +74,8 @@ Partial Public Class GpsForm
         poscmd.Top = b - poscmd.Height
         inbox.Top = poscmd.Top
         LatLonButton.Top = poscmd.Top
-        UsButton.Top = poscmd.Top
-        OkButton.Top = poscmd.Top
+        PlatformButton.Top = poscmd.Top
+        MinimizeBoxButton.Top = poscmd.Top
 
         mapdw = dwidth
         mapdh = dheight - 32
@@ -177,9 +177,9 @@ Partial Public Class GpsForm
             resetcmd.Left = 0
             resetcmd.Top = regtext.Top - resetcmd.Height
             apwindt.Top = resetcmd.Top
-            ApplyButton.Top = resetcmd.Top
-            ApplyButton.Left = dwidth - ApplyButton.Width
-            apwindt.Left = ApplyButton.Left - apwindt.Width
+            AutopilotButton.Top = resetcmd.Top
+            AutopilotButton.Left = dwidth - AutopilotButton.Width
+            apwindt.Left = AutopilotButton.Left - apwindt.Width
             saytxt.Top = resetcmd.Top - saytxt.Height
         Else
             saytxt.Top = (dheight - bsize - saytxt.Height)
@@ -241,19 +241,19 @@ Partial Public Class GpsForm
             bbusy.Width = 16 * _vgaFactor
             bbusy.Height = bsize
 
-            ZoomButton.Top = d
-            CancelButton.Top = d
+            ZoomOutButton.Top = d
+            ZoomInButton.Top = d
             bhomeg.Top = d
             buthome.Top = d
             butcat.Top = d
-            QuitButton.Top = d
+            TalkMenuButton.Top = d
 
-            ZoomButton.Left = dwidth - bsize * 2
-            CancelButton.Left = dwidth - bsize * 3
+            ZoomOutButton.Left = dwidth - bsize * 2
+            ZoomInButton.Left = dwidth - bsize * 3
             bhomeg.Left = dwidth - bsize * 4
             buthome.Left = dwidth - bsize * 5
             butcat.Left = dwidth - bsize * 6
-            QuitButton.Left = dwidth - bsize * 7
+            TalkMenuButton.Left = dwidth - bsize * 7
 
         End If
 
@@ -262,13 +262,13 @@ Partial Public Class GpsForm
         If dwidth > dheight Then
 
             If dmode = 1 Or dmode = 2 Or dmode = 7 Or dmode = 9 Then
-                QuitButton.Left = dwidth - bsize * 9
+                TalkMenuButton.Left = dwidth - bsize * 9
                 butdials.Left = dwidth - bsize * 8
 
             End If
             If dmode = 5 Then
                 buthome.Left = dwidth - bsize * 9
-                DirectionsButton.Left = dwidth - bsize * 8
+                DestinationButton.Left = dwidth - bsize * 8
             End If
 
 
@@ -521,9 +521,9 @@ Partial Public Class GpsForm
 
             Dim ajmax As Integer = 0
             If talkalt > 0 Then ajmax = 0
-            _jumpCount = _jumpCount + 1
-            If _jumpCount > ajmax Then _jumpCount = 0
-            If _jumpCount > 0 Then Exit Sub
+            _ggaSkipCount = _ggaSkipCount + 1
+            If _ggaSkipCount > ajmax Then _ggaSkipCount = 0
+            If _ggaSkipCount > 0 Then Exit Sub
 
 
             ' Empty field straight after the sentence type means the receiver has no data yet.

@@ -116,7 +116,7 @@ quit1:
             FormatLatLonText(lat, lon, txt1) : gridout = txt1 : Exit Sub
         End If
         '
-        For i = 1 To PointCount
+        For i = 1 To SquareCount
             '   UK
             If xg >= SquareX(i) And xg < (SquareX(i) + 100) Then
                 If yg >= SquareY(i) And yg < (SquareY(i) + 100) Then
@@ -189,7 +189,7 @@ quit1:
             FormatLatLonText(lat, lon, txt1) : gridout = txt1 : Exit Sub
         End If
         '
-        For i = 1 To PointCount
+        For i = 1 To SquareCount
             '   UK
             If xgg >= SquareX(i) And xgg < (SquareX(i) + 100) Then
                 If ygg >= SquareY(i) And ygg < (SquareY(i) + 100) Then

@@ -904,7 +904,7 @@ Partial Public Class GpsForm
                 addshowsay(Out1)
             End If
         Else
-            If _altHeading <> -1 Then
+            If hdgx <> -1 Then
                 addshowsay(Out1 + " " + o2c)
             Else
                 addshowsay(Out1)
@@ -915,13 +915,13 @@ Partial Public Class GpsForm
         If syntax <> Japanese Then
 
             saydist(disbox)
-            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And _altHeading <> -1) Then saydirect(ocdest)
+            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And hdgx <> -1) Then saydirect(ocdest)
         End If
 
 
         If syntax = Japanese Then
             sound("fromhere.wav")
-            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And _altHeading <> -1) Then saydirect(ocdest)
+            If (xmode = 0 And _ownHeading <> -1) Or (xmode <> 0 And hdgx <> -1) Then saydirect(ocdest)
             saydist(at1)
             sound("is.wav")
         End If
@@ -1010,7 +1010,7 @@ Partial Public Class GpsForm
         If xmode = 0 Then
             hdg = _ownHeading
         Else
-            hdg = _altHeading
+            hdg = hdgx
         End If
 
         ' A negative heading means no movement, so "not moving" is said and no speed is given.

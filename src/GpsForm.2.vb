@@ -41,7 +41,7 @@ Inherits System.Windows.Forms.Form
     ''' </summary>
     Public Const MAXNREF As Integer = 400
     Dim gref(MAXNREF) As String, _referenceX(MAXNREF) As Single, _referenceY(MAXNREF) As Single, cref(MAXNREF) As String, tref(MAXNREF) As String
-    Dim _countryCodes(200), ccname(200) As String
+    Dim _categoryCodes(200), ccname(200) As String
     Dim mapbit As New System.Drawing.Bitmap(800, 800)
     Dim mapg As Graphics = Graphics.FromImage(CType(mapbit, Image))
     Dim carbit As New System.Drawing.Bitmap(24, 24)
@@ -59,7 +59,7 @@ Inherits System.Windows.Forms.Form
     Dim _gazetteerCategories(30000), _gazetteerNames(30000), _gazetteerRefs(30000) As String
     Dim namwhat(10), catwhat(10), wavwhat(10), morewhat(10) As String
     Dim latwhat(10), lonwhat(10) As Single, linewhat(10) As Integer, ifound(100) As Integer
-    Dim grgi(2000) As String, _rgiDistances(2000) As Single, _rgiHeadings(2000) As Integer, hthrgi(2000) As Integer
+    Dim grgi(2000) As String, _rgiTriggerDistances(2000) As Single, _rgiHeadings(2000) As Integer, hthrgi(2000) As Integer
     Dim _rgiWavFiles(2000) As String, bmprgi(2000) As String, _rgiTexts(2000) As String
     Dim latrgi(2000) As Single, lonrgi(2000) As Single
     Dim rgibit As New System.Drawing.Bitmap(240, 240)

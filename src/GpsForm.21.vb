@@ -4,7 +4,7 @@ Partial Public Class GpsForm
     'For Timer1:
     '=============================
     'for searching GPSS.GTX File:
-    Private _axisRatio As Single
+    Private _lastLoadDisplayTime As Single
     Private _timerIntervalState As Integer
 
     ''' <summary>
@@ -26,7 +26,7 @@ Partial Public Class GpsForm
             yg = yg + lastyccc
             GoTo 3
         End If
-        For i = 1 To PointCount
+        For i = 1 To SquareCount
             If SquareLetters(i) = en Then
                 lastxccc = SquareX(i)
                 lastyccc = SquareY(i)
@@ -462,10 +462,10 @@ Partial Public Class GpsForm
 
             ttotbusy += (t2moni - t1moni)
             If showloading > 0 Then
-                ' _axisRatio holds the time of the last load display, so the figure is shown at
+                ' _lastLoadDisplayTime holds the time of the last load display, so the figure is shown at
                 ' most every 5 seconds.
-                If seconds() - _axisRatio > 5 Then
-                    _axisRatio = seconds()
+                If seconds() - _lastLoadDisplayTime > 5 Then
+                    _lastLoadDisplayTime = seconds()
                     pcload = Int(100 * ttotbusy / (ttotbusy + ttotidle))
                     Call displayit(CStr(pcload) + " % CPU load " + tlagt)
                 End If
@@ -474,7 +474,7 @@ Partial Public Class GpsForm
         End If
     End Sub
 
-    Private Sub logo_Click(ByVal sender As System.Object, _
+    Private Sub bmenu_Click(ByVal sender As System.Object, _
                            ByVal e As System.EventArgs) Handles bmenu.Click
         On Error Resume Next
         Call dologoclick()
@@ -498,7 +498,7 @@ Partial Public Class GpsForm
             moreinfobgd.Visible = False       'close more info window
             dmode = lastdmodemore
         ElseIf talkmenu.Visible = True Then
-            If OkButton.Text = ">OK" Then
+            If MinimizeBoxButton.Text = ">OK" Then
                 Me.ControlBox = True
                 Me.MinimizeBox = True
             Else
@@ -531,8 +531,8 @@ Partial Public Class GpsForm
             b2 = New Bitmap(_dataPath & "BOKSPEAK.BMP")
             'Determine quiet or talk mode by what mode we will be in AFTER the click
             If onspeak = 0 Then 'we are talking, go to Quiet
-                QuitButton.Image = b1
-                QuitButton.Refresh()
+                TalkMenuButton.Image = b1
+                TalkMenuButton.Refresh()
                 ' Setting abortspeak with nsounds = 0 flushes anything queued. onspeak is raised
                 ' only long enough to speak the "quiet" reply, then speaking is cut off again.
                 abortspeak = 1
@@ -547,8 +547,8 @@ Partial Public Class GpsForm
                 abortspeak = 1
                 nsounds = 0
             Else
-                QuitButton.Image = b2
-                QuitButton.Refresh()
+                TalkMenuButton.Image = b2
+                TalkMenuButton.Refresh()
                 onspeak = 1
                 usesoundq = 1
                 abortspeak = 0
@@ -745,9 +745,9 @@ Partial Public Class GpsForm
     End Sub   'asks answer a yes-no question
     '----------------------------------------------------------
     Private Sub butq_Click(ByVal sender As System.Object, _
-                           ByVal e As System.EventArgs) Handles QuitButton.Click
+                           ByVal e As System.EventArgs) Handles TalkMenuButton.Click
         On Error Resume Next
-        Call EnterQuietMode()
+        Call OpenTalkMenu()
     End Sub
 
 End Class

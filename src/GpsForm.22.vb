@@ -190,7 +190,7 @@ Partial Public Class GpsForm
 
 	End Sub
 
-	Sub EnterQuietMode()
+	Sub OpenTalkMenu()
 		On Error Resume Next
 		buttonfeedback(6)
 		stopwaw = 0
@@ -200,7 +200,7 @@ Partial Public Class GpsForm
 		dmode = 13
 	End Sub
 
-	Private Sub butd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DirectionsButton.Click
+	Private Sub butd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles DestinationButton.Click
 		On Error Resume Next
 		buttonfeedback(4)
 		usesoundq = 0
@@ -218,7 +218,7 @@ Partial Public Class GpsForm
 			afternewmap() : caldisdirdes() : drawinstru() : MapPicture.Refresh()
 			destion = 1 : instru.Visible = True
 			Dim foreimage1 As New Bitmap(_dataPath & "DESTION.BMP")
-			DirectionsButton.Image = foreimage1
+			DestinationButton.Image = foreimage1
 			sayanddisp("the destination is ON", "DESTION.WAV")
 			refmorefind = ""
 			' The old more-info reference is cleared together with its file for the new
@@ -234,13 +234,13 @@ Partial Public Class GpsForm
 			If destion = 0 Then
 				destion = 1 : desti.Visible = True : instru.Visible = True
 				Dim foreimage1 As New Bitmap(_dataPath & "DESTION.BMP")
-				DirectionsButton.Image = foreimage1
+				DestinationButton.Image = foreimage1
 				drawinstru() : readrgifile() : forcemaprefresh()
 				sayanddisp("the destination is ON", "DESTION.WAV")
 			Else
 				destion = 0 : instru.Visible = False
 				Dim foreimage2 As New Bitmap(_dataPath & "DESTIOFF.BMP")
-				DirectionsButton.Image = foreimage2
+				DestinationButton.Image = foreimage2
 				desti.Visible = False
 				drawinstru() : forcemaprefresh()
 				sayanddisp("the destination is OFF", "DESTIOFF.WAV")
@@ -320,12 +320,12 @@ Partial Public Class GpsForm
 			stopwaw = 1 : Exit Sub
 		End If
 		For i = 1 To GreenColorCode
-			mapll2xdyd(latwhat(i), lonwhat(i), ReservedOffsetX, _angleDelta2)
+			mapll2xdyd(latwhat(i), lonwhat(i), _mapPixelX, _mapPixelY)
 			' mapll2xdyd gives the original bitmap's pixels; the tap is in the displayed, stretched ones.
-			If _originalBitmapWidth < dwidth Or _originalBitmapHeight < dheight Then ReservedOffsetX = ReservedOffsetX * _bitmapWidth / _originalBitmapWidth : _angleDelta2 = _angleDelta2 * _bitmapHeight / _originalBitmapHeight
+			If _originalBitmapWidth < dwidth Or _originalBitmapHeight < dheight Then _mapPixelX = _mapPixelX * _bitmapWidth / _originalBitmapWidth : _mapPixelY = _mapPixelY * _bitmapHeight / _originalBitmapHeight
 			' A tap within 7 pixels of a point that has more-info opens that info instead of
 			' moving the cursor.
-			If Math.Abs(xx - ReservedOffsetX) < 7 And Math.Abs(yy - _angleDelta2) < 7 Then
+			If Math.Abs(xx - _mapPixelX) < 7 And Math.Abs(yy - _mapPixelY) < 7 Then
 				If Len(morewhat(i)) > 0 Then
 					latfind = latwhat(i) : lonfind = lonwhat(i)
 					namfind = namwhat(i) : wavfind = wavwhat(i)
@@ -364,15 +364,15 @@ Partial Public Class GpsForm
 		MapPixelToLatLon(xx, yy, fx, fy)
 		FormatLatLonText(fx, fy, tapwhere)
 		latx = fx : lonx = fy
-		' _cornerRadius/_clipRatio hold the previous tap, so a move under 1000 gives a heading. A
-		' longer jump sets _altHeading to -1.
-		lllltorb(_cornerRadius, _clipRatio, latx, lonx, dist, hwdg)
+		' _lastTapLatitude/_lastTapLongitude hold the previous tap, so a move under 1000 gives a heading. A
+		' longer jump sets hdgx to -1.
+		lllltorb(_lastTapLatitude, _lastTapLongitude, latx, lonx, dist, hwdg)
 		If dist < 1000 Then 'dist is how far the new coord is from the previous one
-			_altHeading = hwdg
+			hdgx = hwdg
 		Else
-			_altHeading = -1
+			hdgx = -1
 		End If
-		_cornerRadius = latx : _clipRatio = lonx
+		_lastTapLatitude = latx : _lastTapLongitude = lonx
 		latpos = latx : lonpos = lonx
 		translate("destination", nampos)
 		usertap() : wasfind = 0
@@ -386,11 +386,11 @@ Partial Public Class GpsForm
 			autopanll(latpos, lonpos)
 		End If
 		inbox.Text = tapwhere
-		LatLonToPixel(latx, lonx, ReservedOffsetX, _angleDelta2)
-		_bumpLevel = curpos.Width / 2
+		LatLonToPixel(latx, lonx, _mapPixelX, _mapPixelY)
+		_curposHalfWidth = curpos.Width / 2
 		curpos.Visible = False
 		' Centres the cursor on the tapped pixel by half its width.
-		curpos.Top = _angleDelta2 - _bumpLevel : curpos.Left = ReservedOffsetX - _bumpLevel
+		curpos.Top = _mapPixelY - _curposHalfWidth : curpos.Left = _mapPixelX - _curposHalfWidth
 		drawcurpos() : curpos.Visible = True : curpos.Refresh()
 	End Sub
 
@@ -415,13 +415,13 @@ Partial Public Class GpsForm
 	End Sub
 
 
-	Private Sub butz_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomButton.Click
+	Private Sub butz_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomOutButton.Click
 		On Error Resume Next
 		buttonfeedback(2)
 		zoomout()
 	End Sub
 
-	Private Sub butx_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CancelButton.Click
+	Private Sub butx_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ZoomInButton.Click
 		On Error Resume Next
 		buttonfeedback(2)
 		zoomin1()
@@ -466,12 +466,12 @@ Partial Public Class GpsForm
 		Dim latq As Single, lonq As Single
 		Dim dhy As Single, disth As Single
 		buttonfeedback(7)
-		If xmode = 0 Then latq = _gpsLatitude : lonq = longpsp Else latq = latx : lonq = lonx
-		lllltorb(_bearingOffset, _angleDelta, latq, lonq, disth, dhy)
+		If xmode = 0 Then latq = latgpsp : lonq = longpsp Else latq = latx : lonq = lonx
+		lllltorb(_searchAnchorLatitude, _searchAnchorLongitude, latq, lonq, disth, dhy)
 		' Only after moving more than 0.3 from the last search anchor does nfound reset, so the
 		' search starts again from the nearest result.
 		If disth > 0.3 Then
-			_bearingOffset = latq : _angleDelta = lonq
+			_searchAnchorLatitude = latq : _searchAnchorLongitude = lonq
 			putinmenu()
 			nfound = 0
 		End If
@@ -502,14 +502,14 @@ Partial Public Class GpsForm
 				' A follow-on search that returns NULL resets nfound and tries once more. A third
 				' NULL in a row gives up.
 				If namd = "NULL" Then
-					_frameIndex = _frameIndex + 1
-					If _frameIndex < 3 Then
+					_nullSearchCount = _nullSearchCount + 1
+					If _nullSearchCount < 3 Then
 						nfound = 0
 					Else
-						_frameIndex = 0 : Exit Do
+						_nullSearchCount = 0 : Exit Do
 					End If
 				Else
-					_frameIndex = 0 : Exit Do
+					_nullSearchCount = 0 : Exit Do
 				End If
 			Else
 				Exit Do
@@ -604,7 +604,7 @@ Partial Public Class GpsForm
 		Else
 			caldisdirdes() : drawinstru() : instru.Visible = True : MapPicture.Refresh()
 			Dim foreimage1 As New Bitmap(_dataPath & "DESTION.BMP")
-			DirectionsButton.Image = foreimage1
+			DestinationButton.Image = foreimage1
 		End If
 		readrgifile()
 		findspot.Visible = True
@@ -624,7 +624,7 @@ Partial Public Class GpsForm
 
 	End Sub
 
-	Dim _cachedValue As Object 'carries the file root over between calls rather than using nfound
+	Dim _lastMoreInfoRoot As Object 'carries the file root over between calls rather than using nfound
 	''' <summary>
 	''' Shows the extra picture and sound for refmorefind. A root ending in "#" starts a numbered
 	''' set Root1..Root9, then Root0. The first call for a new "#" root shows only Root1 and then
@@ -641,8 +641,8 @@ Partial Public Class GpsForm
 
 		Dim nam As String = refmorefind
 		gotmoreinfo = 0 : doingmore = 1 : png0c = 0
-		If nam <> _cachedValue Then  'if same file try next k value
-			_cachedValue = nam
+		If nam <> _lastMoreInfoRoot Then  'if same file try next k value
+			_lastMoreInfoRoot = nam
 			' png0c=1 makes the loop stop after Root1, and doingmore=0 keeps that first pass
 			' silent.
 			If Mid(nam, Len(nam), 1) = "#" Then png0c = 1 : doingmore = 0

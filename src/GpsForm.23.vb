@@ -2,7 +2,7 @@ Partial Public Class GpsForm
     Inherits System.Windows.Forms.Form
 
     Sub domap()
-        Dim s1 As String, t As Single, iltry As String, latadd As Single, T1 As Integer, par1 As Integer, trd As Integer, par2 As Single
+        Dim s1 As String, t As Single, iltry As String, latadd As Single, labelcolour As Integer, par1 As Integer, trd As Integer, par2 As Single
         Dim lomax As Single, lamax As Single, tiack As Single, latt As Single, lont As Single
         Dim ila1 As Integer, ila2 As Integer, iLo As Integer, bil As Integer, i As Integer, ilat As Integer, ilon As Integer
         Dim pil As String, seas As String, senum As String, gr As Graphics, trh As Integer
@@ -14,10 +14,10 @@ Partial Public Class GpsForm
         Dim inf As System.IO.FileInfo, chkvec As System.IO.FileStream, vecdat As System.IO.BinaryReader
         Dim ivx1 As Short, ivy1 As Short, ivx2 As Short, ivy2 As Short, ivxr As Short, ivyr As Short, slen As Integer, nxtlen As Integer
         Dim savx2 As Single, savy2 As Single, vx1 As Single, vy1 As Single, vx2 As Single, vy2 As Single
-        Dim PenSz As Integer, RoadColor As Color, RoadStyle As Integer, ntrib As Integer, TriCnt As Integer, s2 As Integer
-        Dim CityloM As Single, CitylatM As Single, CityloXP As Single, CityloToX As Single, CitylaYP As Single, CitylaYT As Single
+        Dim PenSz As Integer, RoadColor As Color, RoadStyle As Integer, ntrib As Integer, OnScreenSegmentCount As Integer, s2 As Integer
+        Dim PixelsPerDegLon As Single, PixelsPerDegLat As Single, SegMidLat As Single, SegStartX As Single, SegEndX As Single, SegStartY As Single, SegEndY As Single
         Dim diflat As Single, diflaom As Single, ordadd As Long, sbnum As Integer, liv As Integer
-        Dim CityLat As Single, Citylat2 As Single, CityLon As Single, CityLon2 As Single, CityLonM As Single
+        Dim SegStartLat As Single, SegEndLat As Single, SegStartLon As Single, SegEndLon As Single, SegMidLon As Single
         Dim dnormx As Single, dnormy As Single, bvec As Single, lom As Single, lov As Single, rx As Single, ra As Single
         Dim namesfile As String, inf2 As System.IO.FileInfo, sr As System.IO.StreamReader, tx As String, jm As Integer
         Dim cntr As Integer, lastenda As Single, dipban As String
@@ -26,9 +26,9 @@ Partial Public Class GpsForm
         If tileon(mapn) = 0 Then Exit Sub         'no need to draw!
         ' Static values live across calls. They hold the cached segments and the window they were
         ' loaded for.
-        Static _byteOffset As Long, _byteTotal As Long, _byteReserve As Long
-        Static _centerLat As Single, _centerLon As Single, _cursorOffset As Single
-        Static _compressedReadMode As Integer, _queueIndex As Integer
+        Static _segmentCount As Long, _segmentCountAfterH As Long, _segmentCountAfterR As Long
+        Static _cacheCenterLat As Single, _cacheCenterLon As Single, _cacheLatSpan As Single
+        Static _compressedReadMode As Integer, _labelCount As Integer
 
         If dmode<>0 Then 'map
             par2=trace.TOP
@@ -51,7 +51,7 @@ Partial Public Class GpsForm
         MapPicture.Left = -xpanlast
         MapPicture.Top = -ypanlast
         MapPicture.Refresh()
-        Static _bitmapSlots(32766) As Integer, _bumpTable(32766) As Single, _bezierPoints(32766) As Single, _cellBounds(32766) As Single, _centerOffsets(32766) As Single, _channelMap(32766) As Integer
+        Static _segmentLayers(32766) As Integer, _segmentLat1(32766) As Single, _segmentLon1(32766) As Single, _segmentLat2(32766) As Single, _segmentLon2(32766) As Single, _segmentLengthWords(32766) As Integer
         Static _labelList(1000) As String
         trd = par1
 
@@ -87,11 +87,11 @@ Partial Public Class GpsForm
         ' A reload is needed when the window is now smaller than at the last load, or when it
         ' reaches past the cached area. Otherwise the static arrays from an earlier call are drawn
         ' again.
-        If latadd < _cursorOffset Then bil = 1
-        If _centerLat + lomax / 2 < maplat2 Then bil = 1
-        If _centerLat - lomax / 2 > maplat1 Then bil = 1
-        If _centerLon + lamax / 2 < maplon2 Then bil = 1
-        If _centerLon - lamax / 2 > maplon1 Then bil = 1
+        If latadd < _cacheLatSpan Then bil = 1
+        If _cacheCenterLat + lomax / 2 < maplat2 Then bil = 1
+        If _cacheCenterLat - lomax / 2 > maplat1 Then bil = 1
+        If _cacheCenterLon + lamax / 2 < maplon2 Then bil = 1
+        If _cacheCenterLon - lamax / 2 > maplon1 Then bil = 1
 
         pd = 0
         mapll2xdyd(latpos, lonpos, xfind, yfind)
@@ -119,9 +119,9 @@ Partial Public Class GpsForm
         If bil > 0 Then
             gotvec = 0
             traceitran("reading mapping ...")
-            _cursorOffset = latadd : _centerLat = latt : _centerLon = lont
-            latlmin = _centerLat - lomax / 2 : latlmax = _centerLat + lomax / 2 : linlmin = _centerLon - lamax / 2 : linlmax = _centerLon + lamax / 2
-            _byteOffset = 0
+            _cacheLatSpan = latadd : _cacheCenterLat = latt : _cacheCenterLon = lont
+            latlmin = _cacheCenterLat - lomax / 2 : latlmax = _cacheCenterLat + lomax / 2 : linlmin = _cacheCenterLon - lamax / 2 : linlmax = _cacheCenterLon + lamax / 2
+            _segmentCount = 0
             ' Layers -2 to 2 are files T, W, H, R and S, and each segment stores its layer number.
             For mapinc = -2 To 2
                 ' For S tiles in a single degree band, only the tenth-degree slices that cover the
@@ -232,17 +232,17 @@ Partial Public Class GpsForm
                                                         ' The arrays hold at most 32766 segments, with index
                                                         ' 0 unused. Later segments are dropped without
                                                         ' notice.
-                                                        If _byteOffset < 32766 Then
-                                                            _byteOffset = _byteOffset + 1
+                                                        If _segmentCount < 32766 Then
+                                                            _segmentCount = _segmentCount + 1
                                                             vx2 = lo + ivx2 / 10000 : vy2 = la + ivy2 / 10000
-                                                            _bitmapSlots(_byteOffset) = mapinc
+                                                            _segmentLayers(_segmentCount) = mapinc
                                                             AdjustForHawaii(vx1, vy1)
                                                             AdjustForHawaii(vx2, vy2)
-                                                            _bumpTable(_byteOffset) = vx1
-                                                            _bezierPoints(_byteOffset) = vy1
-                                                            _cellBounds(_byteOffset) = vx2
-                                                            _centerOffsets(_byteOffset) = vy2
-                                                            _channelMap(_byteOffset) = slen
+                                                            _segmentLat1(_segmentCount) = vx1
+                                                            _segmentLon1(_segmentCount) = vy1
+                                                            _segmentLat2(_segmentCount) = vx2
+                                                            _segmentLon2(_segmentCount) = vy2
+                                                            _segmentLengthWords(_segmentCount) = slen
                                                         End If
                                                     End If
                                                 End If
@@ -259,8 +259,8 @@ Partial Public Class GpsForm
                 Next ilon
                 ' Counts after the H layer and after the R layer. The name pass uses them as scan
                 ' limits.
-                If mapinc = 0 Then _byteTotal = _byteOffset
-                If mapinc = 1 Then _byteReserve = _byteOffset
+                If mapinc = 0 Then _segmentCountAfterH = _segmentCount
+                If mapinc = 1 Then _segmentCountAfterR = _segmentCount
             Next
             ' When no tile exists at all, the method leaves before the bitmap is cleared or drawn.
             If gotvec = 0 Then noroads = 1 : timer1off = 0 : showorhide() : Exit Sub
@@ -282,7 +282,7 @@ data0:
 
         traceitran("drawing vector map ...")
 
-        _queueIndex = 0 : TriCnt = 0
+        _labelCount = 0 : OnScreenSegmentCount = 0
         ' s1 holds six-character entries: a layer letter, two digits, two more digits and a style
         ' character. "$" marks names. "H0312_" draws layer H with pen 3 in colour 12.
         For trh = 1 To Len(s1) Step 6
@@ -313,33 +313,33 @@ data0:
                     ntrib = 0
                     ' Pixels per degree. Y is flipped below, so higher latitude sits nearer the
                     ' top.
-                    CityloM = MapPicture.Width / (maplon2 - maplon1)
-                    CitylatM = MapPicture.Height / (maplat2 - maplat1)
-                    For s2 = 1 To _byteOffset
-                        If (_bitmapSlots(s2) = mapinc) Then
-                            ' _queueIndex counts stored names and is reset only once per call.
+                    PixelsPerDegLon = MapPicture.Width / (maplon2 - maplon1)
+                    PixelsPerDegLat = MapPicture.Height / (maplat2 - maplat1)
+                    For s2 = 1 To _segmentCount
+                        If (_segmentLayers(s2) = mapinc) Then
+                            ' _labelCount counts stored names and is reset only once per call.
                             ' After 1000 names, later entries draw nothing.
-                            If _queueIndex >= 1000 Then Exit For
-                            CityloXP = (_bezierPoints(s2) - maplon1) * CityloM : CityloToX = (_centerOffsets(s2) - maplon1) * CityloM
+                            If _labelCount >= 1000 Then Exit For
+                            SegStartX = (_segmentLon1(s2) - maplon1) * PixelsPerDegLon : SegEndX = (_segmentLon2(s2) - maplon1) * PixelsPerDegLon
                             ' A segment is skipped only when both its ends lie off the same side
                             ' of the picture.
-                            If (CityloXP >= 0 Or CityloToX >= 0) Then
-                                If (CityloXP <= MapPicture.Width Or CityloToX <= MapPicture.Width) Then
-                                    CitylaYP = MapPicture.Height - (_bumpTable(s2) - maplat1) * CitylatM : CitylaYT = MapPicture.Height - (_cellBounds(s2) - maplat1) * CitylatM
-                                    If (CitylaYP >= 0 Or CitylaYT >= 0) Then
-                                        If (CitylaYP <= MapPicture.Height Or CitylaYT <= MapPicture.Height) Then
-                                            gr.DrawLine(rp, CInt(CityloXP), CInt(CitylaYP), CInt(CityloToX), CInt(CitylaYT))
+                            If (SegStartX >= 0 Or SegEndX >= 0) Then
+                                If (SegStartX <= MapPicture.Width Or SegEndX <= MapPicture.Width) Then
+                                    SegStartY = MapPicture.Height - (_segmentLat1(s2) - maplat1) * PixelsPerDegLat : SegEndY = MapPicture.Height - (_segmentLat2(s2) - maplat1) * PixelsPerDegLat
+                                    If (SegStartY >= 0 Or SegEndY >= 0) Then
+                                        If (SegStartY <= MapPicture.Height Or SegEndY <= MapPicture.Height) Then
+                                            gr.DrawLine(rp, CInt(SegStartX), CInt(SegStartY), CInt(SegEndX), CInt(SegEndY))
 
                                             ' Dots of radius PenSz/4 at both ends round off the
                                             ' joints between segments.
-                                            gr.DrawEllipse(rb, CInt(CityloXP - rdpsz), CInt(CitylaYP - rdpsz), CInt(rdpsz * 2), CInt(rdpsz * 2))
-                                            gr.DrawEllipse(rb, CInt(CityloToX - rdpsz), CInt(CitylaYT - rdpsz), CInt(rdpsz * 2), CInt(rdpsz * 2))
+                                            gr.DrawEllipse(rb, CInt(SegStartX - rdpsz), CInt(SegStartY - rdpsz), CInt(rdpsz * 2), CInt(rdpsz * 2))
+                                            gr.DrawEllipse(rb, CInt(SegEndX - rdpsz), CInt(SegEndY - rdpsz), CInt(rdpsz * 2), CInt(rdpsz * 2))
 
-                                            If CityloXP > 0 And CityloXP < dwidth Then
-                                                If CitylaYP > 0 And CitylaYP < dheight Then
+                                            If SegStartX > 0 And SegStartX < dwidth Then
+                                                If SegStartY > 0 And SegStartY < dheight Then
                                                     ' Counts the on-screen start points of layers R and
                                                     ' S only.
-                                                    If mapinc > 0 Then TriCnt = TriCnt + 1
+                                                    If mapinc > 0 Then OnScreenSegmentCount = OnScreenSegmentCount + 1
                                                 End If
                                             End If
                                         End If
@@ -352,30 +352,30 @@ data0:
                     Dim rsz As Single
                     rsz = Val(Mid$(s1, trh + 1, 2))
                     rsz = CSng(rsz)
-                    T1 = CInt(Val(Mid(s1, trh + 3, 2)))
+                    labelcolour = CInt(Val(Mid(s1, trh + 3, 2)))
                     diflat = latadd * 50 / dheight
                     diflaom = (maplon2 - maplon1) * 50 / dwidth
 
-                    ordadd = _byteTotal
-                    If mapinc = 1 Then ordadd = _byteReserve
-                    If mapinc = 2 Then ordadd = _byteOffset
+                    ordadd = _segmentCountAfterH
+                    If mapinc = 1 Then ordadd = _segmentCountAfterR
+                    If mapinc = 2 Then ordadd = _segmentCount
                     For sbnum = 1 To ordadd
-                        If (_bitmapSlots(sbnum) = mapinc) Then
-                            If _queueIndex >= 1000 Then Exit For
-                            CityLat = _bumpTable(sbnum) : CityLon = _bezierPoints(sbnum) : Citylat2 = _cellBounds(sbnum) : CityLon2 = _centerOffsets(sbnum)
+                        If (_segmentLayers(sbnum) = mapinc) Then
+                            If _labelCount >= 1000 Then Exit For
+                            SegStartLat = _segmentLat1(sbnum) : SegStartLon = _segmentLon1(sbnum) : SegEndLat = _segmentLat2(sbnum) : SegEndLon = _segmentLon2(sbnum)
                             ' The low 24 bits of the length word give the name position, used
                             ' one-based in the seek.
-                            liv = _channelMap(sbnum) And 16777215
-                            dnormx = Citylat2 - CityLat
-                            dnormy = CityLon2 - CityLon
-                            CityLatM = (CityLat + Citylat2) / 2
-                            CityLonM = (CityLon + CityLon2) / 2
+                            liv = _segmentLengthWords(sbnum) And 16777215
+                            dnormx = SegEndLat - SegStartLat
+                            dnormy = SegEndLon - SegStartLon
+                            SegMidLat = (SegStartLat + SegEndLat) / 2
+                            SegMidLon = (SegStartLon + SegEndLon) / 2
                             ' Labels are anchored at the segment midpoint, and only midpoints
                             ' inside the window are labelled.
-                            If CityLatM >= maplat1 Then
-                                If CityLatM <= maplat2 Then
-                                    If CityLonM >= maplon1 Then
-                                        If CityLonM <= maplon2 Then
+                            If SegMidLat >= maplat1 Then
+                                If SegMidLat <= maplat2 Then
+                                    If SegMidLon >= maplon1 Then
+                                        If SegMidLon <= maplon2 Then
                                             ' The angle uses the latitude difference over the
                                             ' longitude difference, scaled by cos(lat). At 45
                                             ' degrees with equal differences it is about 35
@@ -387,9 +387,9 @@ data0:
                                             Else
                                                 bvec = 90.0#
                                             End If
-                                            lom = (MapPicture.Width * (CityLonM - maplon1)) / (maplon2 - maplon1)
-                                            lov = MapPicture.Height - (MapPicture.Height * (CityLatM - maplat1)) / (maplat2 - maplat1)
-                                            LatLonToFileName(CityLatM, CityLonM, namesfile)
+                                            lom = (MapPicture.Width * (SegMidLon - maplon1)) / (maplon2 - maplon1)
+                                            lov = MapPicture.Height - (MapPicture.Height * (SegMidLat - maplat1)) / (maplat2 - maplat1)
+                                            LatLonToFileName(SegMidLat, SegMidLon, namesfile)
                                             namesfile = namesfile & "$.VEC"
                                             inf2 = New System.IO.FileInfo(_dataPath & namesfile)
                                             Dim chkvec2 As System.IO.FileStream = inf2.OpenRead
@@ -399,10 +399,10 @@ data0:
                                             tx = sr.ReadLine : sr.Close()
                                             ' A name that was already drawn skips the segment, so
                                             ' each road name appears once.
-                                            For jm = 1 To _queueIndex
+                                            For jm = 1 To _labelCount
                                                 If _labelList(jm) = tx Then GoTo nje
                                             Next
-                                            If _queueIndex < 1000 Then _queueIndex = _queueIndex + 1 : _labelList(_queueIndex) = tx
+                                            If _labelCount < 1000 Then _labelCount = _labelCount + 1 : _labelList(_labelCount) = tx
                                             If mapinc = 0 Then
                                                 ' The prefix is 14 characters, so the text is kept
                                                 ' from character 15.
@@ -416,12 +416,12 @@ data0:
                                                 If Len(tx) < 6 Then
                                                     If latadd > 1 Then rsz = 8
                                                     rx = Int(rsz) / 2 : ra = Int(1 + (5 * rx / 7)) * Len(tx)
-                                                    textrot(lom + ra / 2, lov, 0, rsz, T1, tx)
+                                                    textrot(lom + ra / 2, lov, 0, rsz, labelcolour, tx)
                                                 ElseIf latadd < 0.5 Then
-                                                    textrot(lom, lov, bvec, rsz, T1, tx)
+                                                    textrot(lom, lov, bvec, rsz, labelcolour, tx)
                                                 End If
                                             Else
-                                                textrot(lom, lov, bvec, rsz, T1, tx)
+                                                textrot(lom, lov, bvec, rsz, labelcolour, tx)
                                             End If
                                         End If
                                     End If
@@ -443,9 +443,9 @@ nje:
             End If
         Next trh
 
-        ' T1 comes from the last name entry in s1, and stays 0 if there is none.
-        If Not (T1 = 0) And Not (T1 = 8) Then afternewmap()
-        cntr = TriCnt
+        ' labelcolour comes from the last name entry in s1, and stays 0 if there is none.
+        If Not (labelcolour = 0) And Not (labelcolour = 8) Then afternewmap()
+        cntr = OnScreenSegmentCount
 
         Dim datatxt As String
         ' Landmarks use the first s1 entry for size and colour, and are read per whole degree of

@@ -215,17 +215,17 @@ Partial Public Class GpsForm
 		
 	End Sub
 	
-	Private Sub okorxcmd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles OkButton.Click
+	Private Sub okorxcmd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MinimizeBoxButton.Click
 		On Error Resume Next
 		
 		If noexperi > 0 Then
 			Call donoexperi()
-		ElseIf OkButton.Text = ">X" Then 
-			OkButton.Text = ">OK"
+		ElseIf MinimizeBoxButton.Text = ">X" Then 
+			MinimizeBoxButton.Text = ">OK"
             Me.ControlBox = True
             Me.MinimizeBox = True
-		ElseIf OkButton.Text = ">OK" Then 
-			OkButton.Text = ">X"
+		ElseIf MinimizeBoxButton.Text = ">OK" Then 
+			MinimizeBoxButton.Text = ">X"
             Me.ControlBox = True
             Me.MinimizeBox = False
         End If
@@ -243,22 +243,22 @@ Partial Public Class GpsForm
 			Exit Sub
 		End If
 		' Cycles 0 to 3 to 1 to 0. Any other value is left unchanged and no text is formatted.
-		If _utmFormat = 3 Then
-			_utmFormat = 1
-		ElseIf _utmFormat = 0 Then 
-			_utmFormat = 3
-		ElseIf _utmFormat = 1 Then 
-			_utmFormat = 0
+		If _positionFormat = 3 Then
+			_positionFormat = 1
+		ElseIf _positionFormat = 0 Then 
+			_positionFormat = 3
+		ElseIf _positionFormat = 1 Then 
+			_positionFormat = 0
 		End If
 		
 		Dim res As String
-		If _utmFormat = 0 Then
+		If _positionFormat = 0 Then
 			ll2txt15(latgps, longps, res)
 		End If
-		If _utmFormat = 3 Then
+		If _positionFormat = 3 Then
 			FormatLatLonText(latgps, longps, res)
 		End If
-		If _utmFormat = 1 Then
+		If _positionFormat = 1 Then
             latlon2g(latgps, longps, res)
 		End If
 		Call sayanddisp(res, "OK.WAV")
@@ -398,12 +398,12 @@ Partial Public Class GpsForm
 		'prints sat number on the disc
 		
 		lst = 45
-		' xmode 0 uses the own heading and GPS fix. Otherwise it uses _altHeading and latx/lonx.
+		' xmode 0 uses the own heading and GPS fix. Otherwise it uses hdgx and latx/lonx.
 		If xmode = 0 Then
 			llf = _lastOwnHeading
 			lllltorb(latgps, longps, latdest, londest, dif, lst)
 		Else
-			llf = _altHeading
+			llf = hdgx
 			lllltorb(latx, lonx, latdest, londest, dif, lst)
 		End If
 		' Bearing relative to heading, so 0 points straight up. With bearing 90 and heading 45 the
@@ -574,7 +574,7 @@ Partial Public Class GpsForm
 		If xmode = 0 Then
 			compas = _lastOwnHeading
 		Else
-			compas = _altHeading
+			compas = hdgx
 		End If
 		' A negative heading means none is known, so no compass marks are drawn.
 		If compas < 0 Then
@@ -678,8 +678,8 @@ Partial Public Class GpsForm
 		poscmd.Visible = False
 		gps2myplacesnam.Visible = False
 		LatLonButton.Visible = False
-		UsButton.Visible = False
-		OkButton.Visible = False
+		PlatformButton.Visible = False
+		MinimizeBoxButton.Visible = False
 		comcmd.Visible = False
 		comcmd2.Visible = False
 		compars.Visible = False
@@ -806,7 +806,7 @@ Partial Public Class GpsForm
 		Dim latlon As String
 		
 		' Without a fix the previously saved last position is kept.
-		If _gpsFixCount > 0 Then
+		If _gotGpsData > 0 Then
 			FormatLatLonText(latgps, longps, latlon)
 			File.Delete(_dataPath & "GPSSLAST.TXT")
 			swgpsslast = File.AppendText(_dataPath & "GPSSLAST.TXT")

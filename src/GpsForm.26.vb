@@ -566,7 +566,7 @@ Partial Public Class GpsForm
             instru.Visible = True
             MapPicture.Refresh()
             bmp = New Bitmap(_dataPath & "DESTION.BMP")
-            DirectionsButton.Image = bmp
+            DestinationButton.Image = bmp
 
             g2latlon(nname, latpos, lonpos)
             inbox.Text = nname
@@ -897,7 +897,7 @@ Partial Public Class GpsForm
 
     End Sub
 
-    Private Sub uscmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UsButton.Click
+    Private Sub uscmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PlatformButton.Click
         On Error Resume Next
 
         buttonfeedback(0)
@@ -1480,7 +1480,7 @@ Partial Public Class GpsForm
             destion = 0
             instru.Visible = False
             bmp2 = New Bitmap(_dataPath + "DESTIOFF.BMP")
-            DirectionsButton.Image = bmp2
+            DestinationButton.Image = bmp2
             desti.Visible = False
 
             drawinstru()

@@ -240,9 +240,9 @@ nextline:
     Private Sub BMAPFIND_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BMAPFIND.Click
         buttonfeedback(3)
         If mapmode = 3 Then
-            mapmode = _hitIndex
+            mapmode = _mapModeBeforeFind
         Else
-            _hitIndex = mapmode
+            _mapModeBeforeFind = mapmode
             mapmode = 3
         End If
         ttap = seconds() - 300
@@ -491,10 +491,10 @@ nextline:
             gpsfindon = 0
             Exit Sub
         End If
-        _gpsFixCount = 0
+        _gotGpsData = 0
 
         _lastGpsTime = seconds()
-        _gotGpsFixLast = 0
+        _gotGpsDataLast = 0
 
         gpsfindon = 1
         compars.Text = "1"
@@ -726,8 +726,8 @@ nextline:
         Dim aa As New System.Drawing.Bitmap(_dataPath & "BOKSPEAK.BMP")
 
 
-        QuitButton.Image = aa
-        QuitButton.Refresh()
+        TalkMenuButton.Image = aa
+        TalkMenuButton.Refresh()
 
     End Sub
 
@@ -887,7 +887,7 @@ nextline:
         ' GPS fix and switches playback off.
         If recon = 0 Then
             'start recording incoming GPS data from the com port
-            If _gpsFixCount > 0 Then
+            If _gotGpsData > 0 Then
                 recftxt.BackColor = Color.Red
 
                 recfile = recftxt.Text
@@ -933,7 +933,7 @@ nextline:
         dobutfwd()
     End Sub
 
-    Private Sub apcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ApplyButton.Click
+    Private Sub apcmd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutopilotButton.Click
         Dim ss As String
         Dim iz, svan, swing, wi As Integer
         Dim dltwp, rvan, rw, rb As Single
@@ -1091,7 +1091,7 @@ nextline:
             ' When switched on, the start point and heading are taken from the GPS fix when xmode
             ' is 0 and from latx/lonx otherwise. Waypoint flags 1..200 are cleared.
             If autopon > 0 Then
-                ApplyButton.BackColor = Color.LightGreen
+                AutopilotButton.BackColor = Color.LightGreen
                 sayanddisp("Autopilot is ON", "AUTOPON.WAV")
                 ' set sailing dir to here, bot for waypoints and tack searches
                 If xmode = 0 Then
@@ -1101,7 +1101,7 @@ nextline:
                 Else
                     latautop = latx
                     lonautop = lonx
-                    bautop = _altHeading
+                    bautop = hdgx
                 End If
                 bwind = Val(apwindt.Text)
                 vautop = 0
@@ -1118,7 +1118,7 @@ nextline:
                     wpdone(wi) = 0
                 Next
             Else
-                ApplyButton.BackColor = Color.LightGray
+                AutopilotButton.BackColor = Color.LightGray
                 sayanddisp("Autopilot is OFF", "AUTOPOFF.WAV")
                 File.Delete(_dataPath + "AUTOPDAT.TXT")
             End If

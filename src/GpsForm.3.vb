@@ -11,10 +11,10 @@ Partial Public Class GpsForm
         Me.desti = New System.Windows.Forms.PictureBox
         Me.RgiButton = New System.Windows.Forms.PictureBox
         Me.trace = New System.Windows.Forms.Label
-        Me.ZoomButton = New System.Windows.Forms.PictureBox
-        Me.CancelButton = New System.Windows.Forms.PictureBox
-        Me.QuitButton = New System.Windows.Forms.PictureBox
-        Me.DirectionsButton = New System.Windows.Forms.PictureBox
+        Me.ZoomOutButton = New System.Windows.Forms.PictureBox
+        Me.ZoomInButton = New System.Windows.Forms.PictureBox
+        Me.TalkMenuButton = New System.Windows.Forms.PictureBox
+        Me.DestinationButton = New System.Windows.Forms.PictureBox
         Me.butsearch = New System.Windows.Forms.PictureBox
         Me.butcat = New System.Windows.Forms.PictureBox
         Me.MapPicture = New System.Windows.Forms.PictureBox
@@ -33,7 +33,7 @@ Partial Public Class GpsForm
         Me.inbox = New System.Windows.Forms.TextBox
         Me.poscmd = New System.Windows.Forms.Button
         Me.LatLonButton = New System.Windows.Forms.Button
-        Me.OkButton = New System.Windows.Forms.Button
+        Me.MinimizeBoxButton = New System.Windows.Forms.Button
         Me.comcmd = New System.Windows.Forms.Button
         Me.hangupbut = New System.Windows.Forms.Button
         Me.Timer2 = New System.Windows.Forms.Timer
@@ -48,7 +48,7 @@ Partial Public Class GpsForm
         Me.butlang = New System.Windows.Forms.PictureBox
         Me.buthome = New System.Windows.Forms.PictureBox
         Me.brecordi = New System.Windows.Forms.PictureBox
-        Me.UsButton = New System.Windows.Forms.Button
+        Me.PlatformButton = New System.Windows.Forms.Button
         Me.CopyrightBox = New System.Windows.Forms.PictureBox
         Me.gps2myplacesnam = New System.Windows.Forms.TextBox
         Me.LogoPicture = New System.Windows.Forms.PictureBox
@@ -116,7 +116,7 @@ Partial Public Class GpsForm
         Me.BUTPAUSE = New System.Windows.Forms.PictureBox
         Me.BUTRWD = New System.Windows.Forms.PictureBox
         Me.BUTFWD = New System.Windows.Forms.PictureBox
-        Me.ApplyButton = New System.Windows.Forms.Button
+        Me.AutopilotButton = New System.Windows.Forms.Button
         Me.apwindt = New System.Windows.Forms.TextBox
         Me.lplate = New System.Windows.Forms.PictureBox
         Me.YesButton = New System.Windows.Forms.Button
@@ -170,37 +170,37 @@ Partial Public Class GpsForm
         Me.trace.TextAlign = System.Drawing.ContentAlignment.TopCenter
         Me.trace.Visible = False
         '
-        'ZoomButton
+        'ZoomOutButton
         '
-        Me.ZoomButton.BackColor = System.Drawing.SystemColors.HighlightText
-        Me.ZoomButton.Location = New System.Drawing.Point(20, 31)
-        Me.ZoomButton.Name = "butz"
-        Me.ZoomButton.Size = New System.Drawing.Size(32, 32)
-        Me.ZoomButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
+        Me.ZoomOutButton.BackColor = System.Drawing.SystemColors.HighlightText
+        Me.ZoomOutButton.Location = New System.Drawing.Point(20, 31)
+        Me.ZoomOutButton.Name = "butz"
+        Me.ZoomOutButton.Size = New System.Drawing.Size(32, 32)
+        Me.ZoomOutButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         '
-        'CancelButton
+        'ZoomInButton
         '
-        Me.CancelButton.BackColor = System.Drawing.SystemColors.HighlightText
-        Me.CancelButton.Location = New System.Drawing.Point(42, 31)
-        Me.CancelButton.Name = "butx"
-        Me.CancelButton.Size = New System.Drawing.Size(32, 32)
-        Me.CancelButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
+        Me.ZoomInButton.BackColor = System.Drawing.SystemColors.HighlightText
+        Me.ZoomInButton.Location = New System.Drawing.Point(42, 31)
+        Me.ZoomInButton.Name = "butx"
+        Me.ZoomInButton.Size = New System.Drawing.Size(32, 32)
+        Me.ZoomInButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         '
-        'QuitButton
+        'TalkMenuButton
         '
-        Me.QuitButton.BackColor = System.Drawing.SystemColors.HighlightText
-        Me.QuitButton.Location = New System.Drawing.Point(64, 31)
-        Me.QuitButton.Name = "butq"
-        Me.QuitButton.Size = New System.Drawing.Size(32, 32)
-        Me.QuitButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
+        Me.TalkMenuButton.BackColor = System.Drawing.SystemColors.HighlightText
+        Me.TalkMenuButton.Location = New System.Drawing.Point(64, 31)
+        Me.TalkMenuButton.Name = "butq"
+        Me.TalkMenuButton.Size = New System.Drawing.Size(32, 32)
+        Me.TalkMenuButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         '
-        'DirectionsButton
+        'DestinationButton
         '
-        Me.DirectionsButton.BackColor = System.Drawing.SystemColors.HighlightText
-        Me.DirectionsButton.Location = New System.Drawing.Point(86, 41)
-        Me.DirectionsButton.Name = "butd"
-        Me.DirectionsButton.Size = New System.Drawing.Size(32, 32)
-        Me.DirectionsButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
+        Me.DestinationButton.BackColor = System.Drawing.SystemColors.HighlightText
+        Me.DestinationButton.Location = New System.Drawing.Point(86, 41)
+        Me.DestinationButton.Name = "butd"
+        Me.DestinationButton.Size = New System.Drawing.Size(32, 32)
+        Me.DestinationButton.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         '
         'butsearch
         '
@@ -349,13 +349,13 @@ Partial Public Class GpsForm
         Me.LatLonButton.TabIndex = 114
         Me.LatLonButton.Text = "LL"
         '
-        'OkButton
+        'MinimizeBoxButton
         '
-        Me.OkButton.Location = New System.Drawing.Point(206, 107)
-        Me.OkButton.Name = "okorxcmd"
-        Me.OkButton.Size = New System.Drawing.Size(34, 20)
-        Me.OkButton.TabIndex = 117
-        Me.OkButton.Text = ">X"
+        Me.MinimizeBoxButton.Location = New System.Drawing.Point(206, 107)
+        Me.MinimizeBoxButton.Name = "okorxcmd"
+        Me.MinimizeBoxButton.Size = New System.Drawing.Size(34, 20)
+        Me.MinimizeBoxButton.TabIndex = 117
+        Me.MinimizeBoxButton.Text = ">X"
         '
         'comcmd
         '
@@ -460,13 +460,13 @@ Partial Public Class GpsForm
         Me.brecordi.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         Me.brecordi.Visible = False
         '
-        'UsButton
+        'PlatformButton
         '
-        Me.UsButton.Location = New System.Drawing.Point(186, 107)
-        Me.UsButton.Name = "uscmd"
-        Me.UsButton.Size = New System.Drawing.Size(24, 20)
-        Me.UsButton.TabIndex = 166
-        Me.UsButton.Text = "A"
+        Me.PlatformButton.Location = New System.Drawing.Point(186, 107)
+        Me.PlatformButton.Name = "uscmd"
+        Me.PlatformButton.Size = New System.Drawing.Size(24, 20)
+        Me.PlatformButton.TabIndex = 166
+        Me.PlatformButton.Text = "A"
         '
         'CopyrightBox
         '
@@ -997,13 +997,13 @@ Partial Public Class GpsForm
         Me.BUTFWD.SizeMode = System.Windows.Forms.PictureBoxSizeMode.StretchImage
         Me.BUTFWD.Visible = False
         '
-        'ApplyButton
+        'AutopilotButton
         '
-        Me.ApplyButton.Location = New System.Drawing.Point(44, 155)
-        Me.ApplyButton.Name = "apcmd"
-        Me.ApplyButton.Size = New System.Drawing.Size(25, 19)
-        Me.ApplyButton.TabIndex = 640
-        Me.ApplyButton.Text = "AP"
+        Me.AutopilotButton.Location = New System.Drawing.Point(44, 155)
+        Me.AutopilotButton.Name = "apcmd"
+        Me.AutopilotButton.Size = New System.Drawing.Size(25, 19)
+        Me.AutopilotButton.TabIndex = 640
+        Me.AutopilotButton.Text = "AP"
         '
         'apwindt
         '
@@ -1052,7 +1052,7 @@ Partial Public Class GpsForm
         Me.Controls.Add(Me.YesButton)
         Me.Controls.Add(Me.lplate)
         Me.Controls.Add(Me.apwindt)
-        Me.Controls.Add(Me.ApplyButton)
+        Me.Controls.Add(Me.AutopilotButton)
         Me.Controls.Add(Me.BUTFWD)
         Me.Controls.Add(Me.BUTRWD)
         Me.Controls.Add(Me.BUTPAUSE)
@@ -1114,7 +1114,7 @@ Partial Public Class GpsForm
         Me.Controls.Add(Me.LogoPicture)
         Me.Controls.Add(Me.trace)
         Me.Controls.Add(Me.CopyrightBox)
-        Me.Controls.Add(Me.UsButton)
+        Me.Controls.Add(Me.PlatformButton)
         Me.Controls.Add(Me.brecordi)
         Me.Controls.Add(Me.buthome)
         Me.Controls.Add(Me.butlang)
@@ -1125,7 +1125,7 @@ Partial Public Class GpsForm
         Me.Controls.Add(Me.compars2)
         Me.Controls.Add(Me.hangupbut)
         Me.Controls.Add(Me.comcmd)
-        Me.Controls.Add(Me.OkButton)
+        Me.Controls.Add(Me.MinimizeBoxButton)
         Me.Controls.Add(Me.LatLonButton)
         Me.Controls.Add(Me.poscmd)
         Me.Controls.Add(Me.inbox)
@@ -1140,10 +1140,10 @@ Partial Public Class GpsForm
         Me.Controls.Add(Me.dtropt)
         Me.Controls.Add(Me.butcat)
         Me.Controls.Add(Me.butsearch)
-        Me.Controls.Add(Me.DirectionsButton)
-        Me.Controls.Add(Me.QuitButton)
-        Me.Controls.Add(Me.CancelButton)
-        Me.Controls.Add(Me.ZoomButton)
+        Me.Controls.Add(Me.DestinationButton)
+        Me.Controls.Add(Me.TalkMenuButton)
+        Me.Controls.Add(Me.ZoomInButton)
+        Me.Controls.Add(Me.ZoomOutButton)
         Me.Controls.Add(Me.MapPicture)
         Me.KeyPreview = True
         Me.Menu = Me.MainMenu1

@@ -289,7 +289,7 @@ Partial Public Class GpsForm
 
         firstvec = 1
 
-        _utmFormat = 0
+        _positionFormat = 0
 
         nsats = -1
 
@@ -324,7 +324,7 @@ Partial Public Class GpsForm
         bigplace = 6
 
         _dfbCount = 0
-        _altHeading = 45
+        hdgx = 45
 
         CarPicture.Visible = False
         desti.Visible = False
@@ -413,7 +413,7 @@ Partial Public Class GpsForm
             _gpsLogFilter = ""
         End If
 
-        _hasNoFixData = 0
+        _hasSensitiveAreaFile = 0
 
         If File.Exists(_dataPath + "ppchomes.txt") Then
             Dim mhome As StreamReader
@@ -500,13 +500,13 @@ Partial Public Class GpsForm
         BMAPFIND.Image = tbtni
 
         tbtnon = New Bitmap(_dataPath + "BOKSPEAK.BMP")
-        QuitButton.Image = tbtnon
+        TalkMenuButton.Image = tbtnon
 
         tbtnonx = New Bitmap(_dataPath + "BZOOMOUT.BMP")
-        ZoomButton.Image = tbtnonx
+        ZoomOutButton.Image = tbtnonx
 
         tbtni = New Bitmap(_dataPath + "BZOOMIN.BMP")
-        CancelButton.Image = tbtni
+        ZoomInButton.Image = tbtni
 
         tbtni = New Bitmap(_dataPath + "BSEARCH.BMP")
         butsearch.Image = tbtni
@@ -650,14 +650,14 @@ Partial Public Class GpsForm
         BMAPFIND.Height = bsize
 
 
-        CancelButton.Width = bsize
-        CancelButton.Height = bsize
+        ZoomInButton.Width = bsize
+        ZoomInButton.Height = bsize
 
-        ZoomButton.Width = bsize
-        ZoomButton.Height = bsize
+        ZoomOutButton.Width = bsize
+        ZoomOutButton.Height = bsize
 
-        QuitButton.Width = bsize
-        QuitButton.Height = bsize
+        TalkMenuButton.Width = bsize
+        TalkMenuButton.Height = bsize
 
         butcat.Width = bsize
         butcat.Height = bsize
@@ -667,8 +667,8 @@ Partial Public Class GpsForm
 
 
 
-        DirectionsButton.Width = bsize
-        DirectionsButton.Height = bsize
+        DestinationButton.Width = bsize
+        DestinationButton.Height = bsize
 
         butmaint.Width = bsize
         butmaint.Height = bsize

@@ -4,10 +4,10 @@ Partial Public Class GpsForm
     Inherits Form
 
     Private Const GreenColorCode As Integer = 10
-    Private _elapsedTicks As Long
-    Private _rateValue As Single
+    Private _lastNearestNode As Long
+    Private _noRoadsLatitude As Single
     Private _lastGpsTimeText As String
-    Private _angleDelta2 As Single
+    Private _mapPixelY As Single
     Private _altitude As Single
     Private ReservedOffsetY As Single
 
@@ -317,7 +317,7 @@ skip1:
 
         usenvec = 1
         dtropt.CheckState = -1
-        _gotGpsFixLast = -1
+        _gotGpsDataLast = -1
         opencom1()
         opencom2()
 
@@ -368,9 +368,9 @@ skip1:
 
         thefile = _dataPath & "GPSSNOF.TXT"
         If File.Exists(thefile) Then
-            _hasNoFixData = 1
+            _hasSensitiveAreaFile = 1
         Else
-            _hasNoFixData = 0
+            _hasSensitiveAreaFile = 0
         End If
 
         instru.Width = _vgaFactor * 100

@@ -4,7 +4,7 @@ Partial Public Class GpsForm
     Inherits System.Windows.Forms.Form
 
     Dim _scaleFactor As Single
-    Dim ReservedOffsetX As Single
+    Dim _mapPixelX As Single
 
     ''' <summary>
     ''' Draws the sign named tin. A name containing a dot is taken as an image file in the data
@@ -357,7 +357,7 @@ Partial Public Class GpsForm
             ' -3, which becomes 9 below.
             ocdest = Int((bear - _ownHeading + 15) / 30)
         Else
-            ocdest = Int((bear - _altHeading + 15) / 30)
+            ocdest = Int((bear - hdgx + 15) / 30)
         End If
         'oclock
         If ocdest < 1 Then ocdest = ocdest + 12

@@ -6,11 +6,11 @@ Partial Public Class GpsForm
 
 #Region "Declarations"
 
-    Dim _bufferCount As Integer
-    Dim _bitDepth As Integer
-    Dim _beatIndex As Integer
-    Dim _bankIndex As Integer
-    Dim _binIndex As Integer
+    Dim _lastCarMap As Integer
+    Dim _lastCarX As Integer
+    Dim _lastCarY As Integer
+    Dim _lastCarHeading As Integer
+    Dim _lastCarPlatform As Integer
 
 #End Region
 
@@ -402,7 +402,7 @@ Partial Public Class GpsForm
             ' If the map number, pixel position, heading and platform all match the last drawn
             ' values, the car is not redrawn. It is only made visible again, and that only while
             ' hidecar is 0.
-            If mapn = _bufferCount And x = _bitDepth And y = _beatIndex And _ownHeading = _bankIndex And platform = _binIndex Then
+            If mapn = _lastCarMap And x = _lastCarX And y = _lastCarY And _ownHeading = _lastCarHeading And platform = _lastCarPlatform Then
                 If x > GreenColorCode And y > GreenColorCode Then
                     CarPicture.Visible = True
                 End If
@@ -411,11 +411,11 @@ Partial Public Class GpsForm
         End If
         ' The comparison values are saved before drawing, so the next call with the same state
         ' takes the early exit.
-        _bitDepth = x
-        _beatIndex = y
-        _bankIndex = _ownHeading
-        _binIndex = platform
-        _bufferCount = mapn
+        _lastCarX = x
+        _lastCarY = y
+        _lastCarHeading = _ownHeading
+        _lastCarPlatform = platform
+        _lastCarMap = mapn
         ' The picture is offset by half its width so that its centre sits on the vehicle's pixel.
         CarPicture.Top = y - c
         CarPicture.Left = x - c

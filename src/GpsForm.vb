@@ -21,10 +21,10 @@ Partial Public Class GpsForm
     Friend WithEvents desti As System.Windows.Forms.PictureBox
     Friend WithEvents RgiButton As System.Windows.Forms.PictureBox
     Friend WithEvents trace As System.Windows.Forms.Label
-    Friend WithEvents ZoomButton As System.Windows.Forms.PictureBox
-    Friend WithEvents CancelButton As System.Windows.Forms.PictureBox
-    Friend WithEvents QuitButton As System.Windows.Forms.PictureBox
-    Friend WithEvents DirectionsButton As System.Windows.Forms.PictureBox
+    Friend WithEvents ZoomOutButton As System.Windows.Forms.PictureBox
+    Friend WithEvents ZoomInButton As System.Windows.Forms.PictureBox
+    Friend WithEvents TalkMenuButton As System.Windows.Forms.PictureBox
+    Friend WithEvents DestinationButton As System.Windows.Forms.PictureBox
     Friend WithEvents butsearch As System.Windows.Forms.PictureBox
     Friend WithEvents butcat As System.Windows.Forms.PictureBox
     Friend WithEvents MapPicture As System.Windows.Forms.PictureBox
@@ -52,7 +52,7 @@ Partial Public Class GpsForm
     Friend WithEvents inbox As System.Windows.Forms.TextBox
     Friend WithEvents poscmd As System.Windows.Forms.Button
     Friend WithEvents LatLonButton As System.Windows.Forms.Button
-    Friend WithEvents OkButton As System.Windows.Forms.Button
+    Friend WithEvents MinimizeBoxButton As System.Windows.Forms.Button
     Friend WithEvents comcmd As System.Windows.Forms.Button
     Friend WithEvents hangupbut As System.Windows.Forms.Button
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
@@ -70,7 +70,7 @@ Partial Public Class GpsForm
     Friend WithEvents butlang As System.Windows.Forms.PictureBox
     Friend WithEvents buthome As System.Windows.Forms.PictureBox
     Friend WithEvents brecordi As System.Windows.Forms.PictureBox
-    Friend WithEvents UsButton As System.Windows.Forms.Button
+    Friend WithEvents PlatformButton As System.Windows.Forms.Button
     Friend WithEvents CopyrightBox As System.Windows.Forms.PictureBox
     Friend WithEvents gps2myplacesnam As System.Windows.Forms.TextBox
     Friend WithEvents LogoPicture As System.Windows.Forms.PictureBox
@@ -138,7 +138,7 @@ Partial Public Class GpsForm
     Friend WithEvents BUTPAUSE As System.Windows.Forms.PictureBox
     Friend WithEvents BUTRWD As System.Windows.Forms.PictureBox
     Friend WithEvents BUTFWD As System.Windows.Forms.PictureBox
-    Friend WithEvents ApplyButton As System.Windows.Forms.Button
+    Friend WithEvents AutopilotButton As System.Windows.Forms.Button
     Friend WithEvents apwindt As System.Windows.Forms.TextBox
     Friend WithEvents lplate As System.Windows.Forms.PictureBox
     Friend WithEvents YesButton As System.Windows.Forms.Button
@@ -243,7 +243,7 @@ Partial Public Class GpsForm
     ''' </summary>
     Private Declare Function BitBlt Lib "coredll.dll" (ByVal hDestDC As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As IntPtr, ByVal xSrc As Integer, ByVal ySrc As Integer, ByVal dwRop As Integer) As Integer
     Private searchtxt As String
-    Private _hasNoFixData As Integer
+    Private _hasSensitiveAreaFile As Integer
     Private Lmtest As Integer
     Private whatdonebefore As Integer
     Private nwhat As Integer
@@ -340,8 +340,8 @@ Partial Public Class GpsForm
     Private mapedges As Single
     Private mapmargin As Single
 
-    Private _gpsFixCount As Integer
-    Private _gotGpsFixLast As Integer
+    Private _gotGpsData As Integer
+    Private _gotGpsDataLast As Integer
     Private badgps As Integer
     Private latgps As Single
     Private longps As Single
@@ -356,7 +356,7 @@ Partial Public Class GpsForm
     Private navspeed As Single
 
     Private _gpsTimerPrevious As Single
-    Private _gpsLatitude As Single
+    Private latgpsp As Single
     Private longpsp As Single
     Private speedp As Single
     Private _lastOwnHeading As Single
@@ -379,7 +379,7 @@ Partial Public Class GpsForm
     Private owng As String
     Private tavlast As String
 
-    Private PointCount As Integer
+    Private SquareCount As Integer
     Private lasten As String
     Private lastxccc As Single
     Private lastyccc As Single
@@ -398,7 +398,7 @@ Partial Public Class GpsForm
     Private xmode As Integer
     Private latx As Single
     Private lonx As Single
-    Private _altHeading As Single
+    Private hdgx As Single
     Private speedx As Single
     Private startingup As Integer
     Private tstartup As Single
@@ -576,7 +576,7 @@ Partial Public Class GpsForm
     Private German As Integer
     Private Portuguese As Integer
     Private lanpath As String
-    Private _utmFormat As Integer
+    Private _positionFormat As Integer
 
     Private thismapstyle As String
     Private firstvec As Integer
@@ -621,20 +621,20 @@ Partial Public Class GpsForm
     Private bindone As Integer
     Private _lastRgiFile As String
     Private lastwhen As Single
-    Private _hitIndex As Integer
-    Private _interpolation As Single
-    Private _jumpCount As Integer
-    Private _frameIndex As Integer
-    Private _bumpLevel As Single
-    Private _lastLabel As String = ""
+    Private _mapModeBeforeFind As Integer
+    Private _roadChangeTime As Single
+    Private _ggaSkipCount As Integer
+    Private _nullSearchCount As Integer
+    Private _curposHalfWidth As Single
+    Private _lastNodesFile As String = ""
     Private _distanceDelta As Single
-    Private _altitudeOffset As Single
-    Private _cornerRadius As Single
-    Private _clipRatio As Single
-    Private _clipPadding As Single
-    Private _captionText As String
-    Private _bearingOffset As Single
-    Private _angleDelta As Single
+    Private _noRoadsLongitude As Single
+    Private _lastTapLatitude As Single
+    Private _lastTapLongitude As Single
+    Private _lastNodeScanTime As Single
+    Private _lastRgiPointText As String
+    Private _searchAnchorLatitude As Single
+    Private _searchAnchorLongitude As Single
 #End Region
 
 End Class

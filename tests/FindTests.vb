@@ -106,7 +106,7 @@ Public Class FindTests
         Tap(f, 2)
         ' The Red Lion's cross where it shows: on the stretched start map, then on the county map.
         For Each zoom In {False, True}
-            If zoom Then Click(f, "ZoomButton") : SetF(f, "dmode", 14)
+            If zoom Then Click(f, "ZoomOutButton") : SetF(f, "dmode", 14)
             Dim a() As Object = {51.252F, -1.278F, 0F, 0F}
             Run(f, "LatLonToPixel", a)
             Run(f, "map_MouseDown", Nothing, New MouseEventArgs(MouseButtons.Left, 1, CInt(a(2) + GetF(f, "xpanlast")), CInt(a(3) + GetF(f, "ypanlast")), 0))

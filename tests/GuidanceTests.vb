@@ -10,7 +10,7 @@ Public Class GuidanceTests
     Private Sub Drive(f As Object, lat As Single, lon As Single, hdg As Single)
         SetF(f, "xmode", 0) : SetF(f, "usesoundq", 0)
         SetF(f, "latgps", lat) : SetF(f, "longps", lon)
-        SetF(f, "_gpsLatitude", lat) : SetF(f, "longpsp", lon)
+        SetF(f, "latgpsp", lat) : SetF(f, "longpsp", lon)
         SetF(f, "_ownHeading", hdg) : SetF(f, "_lastOwnHeading", hdg)
         SetF(f, "speed", 50)
     End Sub
@@ -89,7 +89,7 @@ Public Class GuidanceTests
         Assert.Equal(51.2509F, CSng(GetF(f, "latrgi")(1)), 4)
         Assert.Equal(50, GetF(f, "_rgiHeadings")(1))
         Assert.Equal(30, GetF(f, "hthrgi")(1))
-        Assert.Equal(60.0F, CSng(GetF(f, "_rgiDistances")(1)))
+        Assert.Equal(60.0F, CSng(GetF(f, "_rgiTriggerDistances")(1)))
         Assert.Equal("RGI$TL", GetF(f, "bmprgi")(2))
         Assert.Equal("straight.wav", GetF(f, "_rgiWavFiles")(1))
         Assert.Equal({0L, 2L, 3L, 4L, 5L, 0L, 5L, 6L, 0L}, CType(GetF(f, "nextnode"), Long()).Take(9).ToArray())

@@ -26,8 +26,8 @@ Public Class MapTests
     ' The segments domap keeps: layer, start and end, name offset.
     Private Function Segments(f As Object) As String()
         Dim r As New List(Of String)
-        For i = 1 To CInt(GetF(f, S & "_byteOffset"))
-            r.Add(String.Format("{0} {1:0.000},{2:0.000} {3:0.000},{4:0.000} {5}", GetF(f, S & "_bitmapSlots")(i), GetF(f, S & "_bumpTable")(i), GetF(f, S & "_bezierPoints")(i), GetF(f, S & "_cellBounds")(i), GetF(f, S & "_centerOffsets")(i), GetF(f, S & "_channelMap")(i) And &HFFFFFF))
+        For i = 1 To CInt(GetF(f, S & "_segmentCount"))
+            r.Add(String.Format("{0} {1:0.000},{2:0.000} {3:0.000},{4:0.000} {5}", GetF(f, S & "_segmentLayers")(i), GetF(f, S & "_segmentLat1")(i), GetF(f, S & "_segmentLon1")(i), GetF(f, S & "_segmentLat2")(i), GetF(f, S & "_segmentLon2")(i), GetF(f, S & "_segmentLengthWords")(i) And &HFFFFFF))
         Next
         Return r.ToArray()
     End Function
@@ -66,7 +66,7 @@ Public Class MapTests
         Dim f = StartForm()
         SetF(f, "startingup", 0)
         Dim seen As New List(Of String)
-        For Each b In {"ZoomButton", "ZoomButton", "ZoomButton", "ZoomButton", "_CancelButton", "_CancelButton", "_CancelButton", "_CancelButton"}
+        For Each b In {"ZoomOutButton", "ZoomOutButton", "ZoomOutButton", "ZoomOutButton", "ZoomInButton", "ZoomInButton", "ZoomInButton", "ZoomInButton"}
             Click(f, b)
             seen.Add(MapName(f))
         Next
@@ -129,16 +129,16 @@ Public Class MapTests
                     "0 51.050,-1.550 51.170,-1.380 41", "0 51.170,-1.380 51.260,-1.220 41", "0 51.260,-1.220 51.330,-1.050 41",
                     "1 51.230,-1.320 51.247,-1.285 16", "1 51.200,-1.200 51.260,-1.260 26", "1 51.247,-1.285 51.260,-1.260 1", "1 51.260,-1.260 51.280,-1.240 1"}
         ' Out to the vector map, on to the world and back: both loads read the same lines.
-        For Each b In {"ZoomButton", "ZoomButton", "ZoomButton", "_CancelButton"}
+        For Each b In {"ZoomOutButton", "ZoomOutButton", "ZoomOutButton", "ZoomInButton"}
             Click(f, b)
         Next
         Assert.Equal("Example roads", MapName(f))
         Assert.Equal(want, Segments(f))
         Dim labels = CType(GetF(f, S & "_labelList"), String())
-        Assert.Equal({"A34", "M3", "Mill Lane", "Downs Road", "Sampleton Road"}, labels.Skip(1).Take(CInt(GetF(f, S & "_queueIndex"))).ToArray())
+        Assert.Equal({"A34", "M3", "Mill Lane", "Downs Road", "Sampleton Road"}, labels.Skip(1).Take(CInt(GetF(f, S & "_labelCount"))).ToArray())
         Assert.Contains(Traced, Function(t) t.StartsWith("map took "))
         ' A refresh of the map (the destination button) keeps the vector drawing.
-        Click(f, "DirectionsButton")
+        Click(f, "DestinationButton")
         Assert.Equal(Drawing.Color.LightGray.ToArgb(), CType(GetF(f, "mapbit"), Drawing.Bitmap).GetPixel(3, 3).ToArgb())
         f.Dispose()
     End Sub
@@ -151,7 +151,7 @@ Public Class MapTests
         File.WriteAllBytes(h, BitConverter.GetBytes(2500S).Concat(BitConverter.GetBytes(-8000S)).Concat(BitConverter.GetBytes(2500S)).Concat(BitConverter.GetBytes(-7500S)).Concat(BitConverter.GetBytes(37)).Concat(File.ReadAllBytes(h)).ToArray())
         File.WriteAllBytes(r, File.ReadAllBytes(r).Take(14).ToArray())
         Dim f = StartForm()
-        Click(f, "ZoomButton") : Click(f, "ZoomButton")
+        Click(f, "ZoomOutButton") : Click(f, "ZoomOutButton")
         Assert.Equal("Example roads", MapName(f))
         Assert.Contains(Traced, Function(t) t.StartsWith("landmarks in 51N001WL.VEC"))
         Assert.Contains(Traced, Function(t) t.StartsWith("map took "))
@@ -166,7 +166,7 @@ Public Class MapTests
         Dim lines = File.ReadAllLines(cfg) : lines(1) = "NULL" : File.WriteAllLines(cfg, lines)
         File.WriteAllLines(Path.Combine(ExeDir, "$LGEO.GTX"), {"$LGEO.GTX geocaches", "header", "END,END,END,END,END"})
         Dim f = StartForm()
-        For i = 1 To 3 : Click(f, "ZoomButton") : Next
+        For i = 1 To 3 : Click(f, "ZoomOutButton") : Next
         Assert.Equal("The World", MapName(f))
         Assert.False(CType(GetF(f, "findspot"), Control).Visible)
         ' No menu cross at 0 N 0 E for the empty menu slots.
@@ -197,15 +197,15 @@ Public Class MapTests
         Assert.Equal(0, GetF(f, "stophelp"))
         Tap(f, "saytxt", 5, 5)
         Assert.Equal(1, GetF(f, "stophelp"))
-        Click(f, "DirectionsButton")
+        Click(f, "DestinationButton")
         Assert.Equal("destination", GetF(f, "namdest"))
         Assert.Equal(GetF(f, "latx"), GetF(f, "latdest"))
         Assert.Equal(1, GetF(f, "destion"))
         Assert.Equal("the destination is ON", Said.Last(Function(t) t.StartsWith("the destination")))
-        Click(f, "DirectionsButton")
+        Click(f, "DestinationButton")
         Assert.Equal(0, GetF(f, "destion"))
         Assert.Equal("the destination is OFF", Said.Last(Function(t) t.StartsWith("the destination")))
-        Click(f, "DirectionsButton")
+        Click(f, "DestinationButton")
         Assert.Equal(1, GetF(f, "destion"))
         Assert.True(CType(GetF(f, "desti"), Control).Visible)
         f.Dispose()

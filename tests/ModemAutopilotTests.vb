@@ -17,14 +17,14 @@ Public Class ModemAutopilotTests
     ' Lets the next moniautop pass run its 10 s, 15 s and course-cycle steps at once.
     Private Sub Due(f As Object)
         Dim past As Single = CSng(Run(f, "seconds")) - 200
-        For Each n In {"_lastCheckTime", "_azimuthValue", "tautop"}
+        For Each n In {"_lastCheckTime", "_lastWaypointCheckTime", "tautop"}
             SetF(f, n, past)
         Next
     End Sub
 
     Private Sub Ap(f As Object, wind As String)
         CType(GetF(f, "apwindt"), Windows.Forms.Control).Text = wind
-        Click(f, "ApplyButton")
+        Click(f, "AutopilotButton")
     End Sub
 
     <Fact>
@@ -77,7 +77,7 @@ Public Class ModemAutopilotTests
     Public Sub AutopilotSpeedAndBearingFromTwoFixes()
         ResetData()
         Dim f = StartForm()
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         Fix(f, "120000", "5114.8200", "00117.1000")
         Ap(f, "090")
         Due(f)
@@ -99,7 +99,7 @@ Public Class ModemAutopilotTests
     Public Sub AutopilotSwitchesToTheNextWaypoint()
         ResetData()
         Dim f = StartForm()
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         Fix(f, "120000", "5115.6000", "00115.6000")
         Ap(f, "090")
         Due(f)
@@ -114,7 +114,7 @@ Public Class ModemAutopilotTests
     Public Sub ApButtonTextCases()
         ResetData()
         Dim f = StartForm()
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         Fix(f, "120000", "5114.8200", "00117.1000")
         Ap(f, "090")
         Assert.Contains("Autopilot is ON", Said)
@@ -131,7 +131,7 @@ Public Class ModemAutopilotTests
         Run(f, "moniautop")
         Assert.DoesNotContain(".", Text(f, "apwindt"))
         Assert.True(File.Exists(Path.Combine(ExeDir, "AUTOPDAT.TXT")))
-        Click(f, "ApplyButton")
+        Click(f, "AutopilotButton")
         Assert.Contains("Autopilot is OFF", Said)
         Assert.False(File.Exists(Path.Combine(ExeDir, "AUTOPDAT.TXT")))
         ' An empty text is wind 0; the autopilot still reports.

@@ -122,7 +122,7 @@ Public Class ReplayTests
         Run(f, "moniall")
         Assert.Equal(Color.Red, CType(GetF(f, "bbusy"), Control).BackColor)
         ' A live RMC on comm1, as monicom1 takes it.
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         SetF(f, "_lastGpsTime", Run(f, "seconds"))
         Run(f, "moniall")
         Drain(f)
@@ -162,7 +162,7 @@ Public Class ReplayTests
         Click(f, "BUTREC")
         Assert.Contains("we need the GPS to be working", Said)
         Assert.Equal(0, GetF(f, "recon"))
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         Click(f, "BUTREC")
         Assert.Contains("I am recording GPS data to NEWTRIP.NME", Said)
         Assert.Equal(Color.Red, CType(GetF(f, "recftxt"), Control).BackColor)

@@ -50,7 +50,7 @@ Public Class SpeechTests
         Assert.Contains(" and 1 mile south of Example House", Said)
         ' Zoomed out to the world map, its own places.
         Do While CInt(GetF(f, "mapn")) <> 1
-            Click(f, "ZoomButton")
+            Click(f, "ZoomOutButton")
         Loop
         Assert.Equal("THEWORLD.WAW", GetF(f, "wawfile"))
         Tick(f, "tlastwaw")
@@ -96,7 +96,7 @@ Public Class SpeechTests
         Assert.Equal("samplton.wav", GetF(f, "wavfind"))
         ' Explore mode at Example House, heading for Sampleton.
         SetF(f, "xmode", 1) : SetF(f, "ttap", Run(f, "seconds")) : SetF(f, "nsats", 8)
-        SetF(f, "latx", 51.247F) : SetF(f, "lonx", -1.285F) : SetF(f, "_altHeading", 50) : SetF(f, "_ownHeading", -1)
+        SetF(f, "latx", 51.247F) : SetF(f, "lonx", -1.285F) : SetF(f, "hdgx", 50) : SetF(f, "_ownHeading", -1)
         Said.Clear()
         Tick(f, "tlastdest")
         Dim q = Drain(f)
@@ -136,7 +136,7 @@ Public Class SpeechTests
         near()
         Assert.DoesNotContain("we are near our destination", Said)
         ' The destination switched off and on again: the warning waits 10 s, then comes again.
-        Click(f, "DirectionsButton") : Click(f, "DirectionsButton")
+        Click(f, "DestinationButton") : Click(f, "DestinationButton")
         near()
         Assert.DoesNotContain("we are near our destination", Said)
         SetF(f, "tdeson", CSng(Run(f, "seconds")) - 11)
@@ -176,17 +176,17 @@ Public Class SpeechTests
         ResetData()
         Dim f = StartForm()
         ' GPSSLAST.TXT as the program writes it, then a new fix reads it back.
-        SetF(f, "_gpsFixCount", 1) : SetF(f, "altavail", 1) : SetF(f, "altm", 150)
+        SetF(f, "_gotGpsData", 1) : SetF(f, "altavail", 1) : SetF(f, "altm", 150)
         Place(f, 51.247F, -1.285F)
         Run(f, "savegpsslast")
-        SetF(f, "altavail", 0) : SetF(f, "altm", 0) : SetF(f, "_gotGpsFixLast", 0)
+        SetF(f, "altavail", 0) : SetF(f, "altm", 0) : SetF(f, "_gotGpsDataLast", 0)
         SetF(f, "_lastGpsTime", Run(f, "seconds"))
         Tick(f)
         Assert.Equal(1, CInt(GetF(f, "altavail")))
         Assert.Equal(492, CInt(GetF(f, "altft")))
         ' Only altitude is on; it climbed 200 ft in the last 20 s.
         SetF(f, "talkwaw", 0) : SetF(f, "talkalt", 1)
-        SetF(f, "_crossTrack", 292) : SetF(f, "_lastClimbTime", CSng(Run(f, "seconds")) - 20)
+        SetF(f, "_lastClimbAltFt", 292) : SetF(f, "_lastClimbTime", CSng(Run(f, "seconds")) - 20)
         Said.Clear()
         Tick(f, "tlastwaw")
         Dim q = Drain(f)
@@ -211,7 +211,7 @@ Public Class SpeechTests
         Dim f = StartForm()
         Place(f, 51.2535F, -1.2725F)
         SetF(f, "speed", 50) : SetF(f, "avspeed", 50) : SetF(f, "_ownHeading", 50)
-        Click(f, "QuitButton")
+        Click(f, "TalkMenuButton")
         Assert.Equal(13, CInt(GetF(f, "dmode")))
         Assert.True(CType(GetF(f, "talkmenu"), Control).Visible)
         For Each b In {"TalkWawButton", "btalkvel", "btalktod", "btalketa"}
@@ -226,7 +226,7 @@ Public Class SpeechTests
         Drain(f)
         Assert.DoesNotContain(Said, Function(s) s.StartsWith("we are") Or s.StartsWith("moving") Or s.StartsWith("ETA") Or s.Contains("o'clock"))
         ' A tap below the rows turns every announcement on; closing says them all.
-        Click(f, "QuitButton")
+        Click(f, "TalkMenuButton")
         Dim menu = CType(GetF(f, "talkmenu"), Control)
         Dim y = 7 * (CInt(GetF(f, "bsize")) + 2)
         GetType(Control).GetMethod("OnMouseDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(menu, {New MouseEventArgs(MouseButtons.Left, 1, 50, y, 0)})

@@ -36,7 +36,7 @@ Public Class StartTests
             seen.Add(GetF(f, "dmode"))
         Next
         Assert.Equal({1, 3, 5, 7, 9, 0, 14}, seen.ToArray())
-        Assert.True(CType(GetF(f, "ZoomButton"), Windows.Forms.Control).Visible)
+        Assert.True(CType(GetF(f, "ZoomOutButton"), Windows.Forms.Control).Visible)
         f.Dispose()
     End Sub
 
@@ -53,10 +53,10 @@ Public Class StartTests
             File.WriteAllLines(Path.Combine(ExeDir, kv.Key), kv.Value)
         Next
         Dim f = StartForm()
-        SetF(f, "_gpsFixCount", 1)
+        SetF(f, "_gotGpsData", 1)
         SetF(f, "_lastGpsTime", Run(f, "seconds"))
         Run(f, "moniall")
-        Assert.Equal(1, GetF(f, "_gotGpsFixLast"))
+        Assert.Equal(1, GetF(f, "_gotGpsDataLast"))
         For Each name In files.Keys.Concat({"ppchomes.txt", CStr(GetF(f, "selfile"))})
             Using s As New FileStream(Path.Combine(ExeDir, name), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
             End Using

@@ -418,11 +418,11 @@ eofix:
             srplay.Close()
             srplay = File.OpenText(_dataPath & playfile)
             ' A StreamReader cannot step back, so rewinding reopens the file and reads forward
-            ' again to playloc. Lines shorter than GreenColorCode characters are skipped
+            ' again to playloc. Lines shorter than 10 characters are skipped
             ' over.
             For i = 1 To playloc
                 ns = srplay.ReadLine
-                If Len(ns) < GreenColorCode Then ns = srplay.ReadLine
+                If Len(ns) < 10 Then ns = srplay.ReadLine
             Next i
             takenmea(ns)
         Else

@@ -129,7 +129,7 @@ Partial Public Class GpsForm
                     trace.Width = CInt(dwidth - bsize - 16 * _vgaFactor)
                 End If
 
-                If dmode = GreenColorCode Then
+                If dmode = 10 Then
                     displaymoreinfo()
                 End If
 
@@ -188,7 +188,7 @@ Partial Public Class GpsForm
                 dmode = lastdmode
                 If moreinfo.Visible = True Then
                     dmodewas = dmode
-                    dmode = GreenColorCode
+                    dmode = 10
                     showorhide()
                     trace.Top = dheight - trace.Height
                     traceit(namfind)

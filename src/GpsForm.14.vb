@@ -303,7 +303,7 @@ Partial Public Class GpsForm
 			ncc = 0
 			' At most 200 categories are read. Each line holds a code followed by the display
 			' name, stored from index 1.
-			Do While oRead.EndOfStream = False And ncc < 200
+			Do While oRead.EndOfStream = False And ncc < maxncc
 				ncc = ncc + 1
 				r = oRead.ReadLine()
 				i = 1
@@ -421,7 +421,7 @@ Partial Public Class GpsForm
                 Exit Sub
             End If
             If Len(g) = 14 Then
-                geo = Mid(g, 1, 2) & Mid(g, 4, 2) & Mid(g, GreenColorCode, 2) & ".GEO"
+                geo = Mid(g, 1, 2) & Mid(g, 4, 2) & Mid(g, 10, 2) & ".GEO"
                 Exit Sub
             End If
         End If

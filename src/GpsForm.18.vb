@@ -127,13 +127,13 @@ quit1:
                     If e < 10000 Then es = "0" & es
                     If e < 1000 Then es = "0" & es
                     If e < 100 Then es = "0" & es
-                    ' GreenColorCode is 10, so together these pad to five digits: 7 becomes 00007.
-                    If e < GreenColorCode Then es = "0" & es
+                    ' Together these pad to five digits: 7 becomes 00007.
+                    If e < 10 Then es = "0" & es
                     ns = n
                     If n < 10000 Then ns = "0" & ns
                     If n < 1000 Then ns = "0" & ns
                     If n < 100 Then ns = "0" & ns
-                    If n < GreenColorCode Then ns = "0" & ns
+                    If n < 10 Then ns = "0" & ns
                     gridout = SquareLetters(i) & " " & es & " " & ns
                 End If
             End If

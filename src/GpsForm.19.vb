@@ -958,7 +958,7 @@ Partial Public Class GpsForm
             txt = "to our right "
         End If
 
-        ' 5 to 7 o'clock is behind; 8 up to GreenColorCode is to the left.
+        ' 5 to 7 o'clock is behind; 8 up to 10 is to the left.
         If (ocdest >= 5) And (ocdest <= 7) Then
 
             If syntax <> Japanese Then side = "behindus.wav"
@@ -966,7 +966,7 @@ Partial Public Class GpsForm
             txt = "behind us "
         End If
 
-        If (ocdest >= 8) And (ocdest <= GreenColorCode) Then
+        If (ocdest >= 8) And (ocdest <= 10) Then
             If syntax <> Japanese Then side = "toourlef.wav"
             If syntax = Japanese Then side = "onourlef.wav"
             txt = "to our left "

@@ -30,18 +30,18 @@ Inherits System.Windows.Forms.Form
     ''' array here follows this rule.
     ''' </summary>
     Dim latnode(5000), lonnode(5000) As Single, nextnode(5000) As Long
-    Dim _dfbLatitudes(10), londfb(10), _dfbBearings(10) As Single, wpdone(200) As Integer
-    Dim _mapLat1(600), _mapLat2(600), _mapLon1(600), _mapLon2(600) As Single, mapname(600), desname(600), mapwaw(600) As String
-    Dim _mapBitmapWidths(600) As Integer, mapbh(600) As Integer, tileon(600) As Integer, mapwidth(600), _mapScores(600) As Single, _isUkGrid(600) As Integer
+    Dim _dfbLatitudes(10), londfb(10), _dfbBearings(10) As Single, wpdone(maxnowp) As Integer
+    Dim _mapLat1(maxmapn), _mapLat2(maxmapn), _mapLon1(maxmapn), _mapLon2(maxmapn) As Single, mapname(maxmapn), desname(maxmapn), mapwaw(maxmapn) As String
+    Dim _mapBitmapWidths(maxmapn) As Integer, mapbh(maxmapn) As Integer, tileon(maxmapn) As Integer, mapwidth(maxmapn), _mapScores(maxmapn) As Single, _isUkGrid(maxmapn) As Integer
     Dim SquareX(90), SquareY(90) As Single, SquareLetters(90) As String
     Dim lathp(100), lonhp(100) As Single, soundsmade(100) As String, soundq(100) As String
-    Dim latwarn(16000), lonwarn(16000) As Single, namwarn(16000) As String
+    Dim latwarn(maxwarn), lonwarn(maxwarn) As Single, namwarn(maxwarn) As String
     ''' <summary>
     ''' An upper index, so the reference arrays hold 401 entries.
     ''' </summary>
     Public Const MAXNREF As Integer = 400
     Dim gref(MAXNREF) As String, _referenceX(MAXNREF) As Single, _referenceY(MAXNREF) As Single, cref(MAXNREF) As String, tref(MAXNREF) As String
-    Dim _categoryCodes(200), ccname(200) As String
+    Dim _categoryCodes(maxncc), ccname(maxncc) As String
     Dim mapbit As New System.Drawing.Bitmap(800, 800)
     Dim mapg As Graphics = Graphics.FromImage(CType(mapbit, Image))
     Dim carbit As New System.Drawing.Bitmap(24, 24)
@@ -55,13 +55,13 @@ Inherits System.Windows.Forms.Form
     Dim instrubit As New System.Drawing.Bitmap(200, 200)
     Dim instrug As Graphics = Graphics.FromImage(CType(instrubit, Image))
     'What's here variables
-    Dim _gazetteerLatitudes(30000), longtx(30000) As Single
-    Dim _gazetteerCategories(30000), _gazetteerNames(30000), _gazetteerRefs(30000) As String
+    Dim _gazetteerLatitudes(MAXGTX), longtx(MAXGTX) As Single
+    Dim _gazetteerCategories(MAXGTX), _gazetteerNames(MAXGTX), _gazetteerRefs(MAXGTX) As String
     Dim namwhat(10), catwhat(10), wavwhat(10), morewhat(10) As String
     Dim latwhat(10), lonwhat(10) As Single, linewhat(10) As Integer, ifound(100) As Integer
-    Dim grgi(2000) As String, _rgiTriggerDistances(2000) As Single, _rgiHeadings(2000) As Integer, hthrgi(2000) As Integer
-    Dim _rgiWavFiles(2000) As String, bmprgi(2000) As String, _rgiTexts(2000) As String
-    Dim latrgi(2000) As Single, lonrgi(2000) As Single
+    Dim grgi(_maxRgiCount) As String, _rgiTriggerDistances(_maxRgiCount) As Single, _rgiHeadings(_maxRgiCount) As Integer, hthrgi(_maxRgiCount) As Integer
+    Dim _rgiWavFiles(_maxRgiCount) As String, bmprgi(_maxRgiCount) As String, _rgiTexts(_maxRgiCount) As String
+    Dim latrgi(_maxRgiCount) As Single, lonrgi(_maxRgiCount) As Single
     Dim rgibit As New System.Drawing.Bitmap(240, 240)
     Dim rgig As Graphics = Graphics.FromImage(CType(rgibit, Image))
     ''' <summary>

@@ -598,10 +598,10 @@ Partial Public Class GpsForm
             dmodewas = dmode
             If dmode = 0 Then
                 dmode = 14
-            ElseIf dmode = GreenColorCode Then               'go back to Expert mode
+            ElseIf dmode = 10 Then               'go back to Expert mode
                 dmode = lastdmodemore
                 ' If lastdmodemore is also 10, the mode would stay at 10, so it falls back to 1.
-                If dmode = GreenColorCode Then
+                If dmode = 10 Then
                     dmode = 1          'BackUp trap, just in case
                     lastdmode = 1
                 End If

@@ -319,7 +319,7 @@ Partial Public Class GpsForm
 		If wawinprogress > 0 Then
 			stopwaw = 1 : Exit Sub
 		End If
-		For i = 1 To GreenColorCode
+		For i = 1 To 10
 			mapll2xdyd(latwhat(i), lonwhat(i), _mapPixelX, _mapPixelY)
 			' mapll2xdyd gives the original bitmap's pixels; the tap is in the displayed, stretched ones.
 			If _originalBitmapWidth < dwidth Or _originalBitmapHeight < dheight Then _mapPixelX = _mapPixelX * _bitmapWidth / _originalBitmapWidth : _mapPixelY = _mapPixelY * _bitmapHeight / _originalBitmapHeight
@@ -332,7 +332,7 @@ Partial Public Class GpsForm
 					FormatLatLonText(latfind, lonfind, gfind)
 					refmorefind = morewhat(i)
 					displayit(namfind)
-					lastdmodemore = dmode : lastdmode = dmode : dmode = GreenColorCode
+					lastdmodemore = dmode : lastdmode = dmode : dmode = 10
 					displaymoreinfo() : Exit Sub
 				End If
 			End If
@@ -615,10 +615,10 @@ Partial Public Class GpsForm
 		wasfind = 1
 		ndtaps = 0
 		If Len(refmorefind) > 0 Then
-			lastdmodemore = dmode : lastdmode = dmode : dmode = GreenColorCode
+			lastdmodemore = dmode : lastdmode = dmode : dmode = 10
 			displaymoreinfo()
 		Else
-			If dmode = GreenColorCode Then dmode = 1 : showorhide()
+			If dmode = 10 Then dmode = 1 : showorhide()
 		End If
 		mapmode = oldver : searching = 0
 

@@ -484,7 +484,7 @@ nje:
         If roadsz = 0 Then LandmarkColor = Color.Black
         If roadsz = 8 Then LandmarkColor = Color.LightGray
         If roadsz = 9 Then LandmarkColor = Color.Blue
-        If roadsz = GreenColorCode Then LandmarkColor = Color.Green
+        If roadsz = 10 Then LandmarkColor = Color.Green
         If roadsz = 11 Then LandmarkColor = Color.Cyan
         If roadsz = 12 Then LandmarkColor = Color.Red
         If roadsz = 13 Then LandmarkColor = Color.Magenta

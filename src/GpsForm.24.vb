@@ -295,7 +295,7 @@ Partial Public Class GpsForm
         Dim mypen As Pen = New Pen(col, 20)
         ' Paints the strip behind the text in the sampled map colour, so any pixel still equal to
         ' col afterwards counts as background and is not copied.
-        gr.DrawLine(mypen, 0, GreenColorCode, ylen * 2, GreenColorCode)
+        gr.DrawLine(mypen, 0, 10, ylen * 2, 10)
 
         'write rotated text in bigger bitmap
         gr.DrawString(t, myfont, s, 0, 0)

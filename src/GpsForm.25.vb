@@ -89,7 +89,7 @@ Partial Public Class GpsForm
 							
 							aline = srvec.ReadLine
 							'Deal with each line of N.VEC file
-							lat = Val(Mid(aline, 1, GreenColorCode))
+							lat = Val(Mid(aline, 1, 10))
 							' Fixed columns: latitude from column 1, longitude from columns 12 to
 							' 22, name from column 24.
 							lon = Val(Mid(aline, 12, 11))
@@ -174,7 +174,7 @@ Partial Public Class GpsForm
 							
 							aline = srvec2.ReadLine
 							' Deal with each line of N.VEC file
-							lat = Val(Mid(aline, 1, GreenColorCode))
+							lat = Val(Mid(aline, 1, 10))
 							lon = Val(Mid(aline, 12, 11))
 							ngot = 24
 							getstr(aline, ngot, nam)
@@ -374,14 +374,14 @@ Partial Public Class GpsForm
 		cby = whatpix * 2
 		instrug.DrawEllipse(scrnpen2, bx1, by1, cbx, cby)
 		
-		' Counts at or above GreenColorCode get a smaller font and a shifted origin.
-		If nsats < GreenColorCode Then 'satellites
+		' Counts at or above 10 get a smaller font and a shifted origin.
+		If nsats < 10 Then 'satellites
 			satfont = New Font("Arial", 8, FontStyle.Regular)
 		Else
 			satfont = New Font("Arial", 6, FontStyle.Regular)
 		End If
 		brush2 = New SolidBrush(Color.Black)
-		If nsats < GreenColorCode Then
+		If nsats < 10 Then
 			bx1 = 87 * _vgaFactor
 			by1 = 3 * _vgaFactor
 		Else

@@ -89,10 +89,10 @@ nextline:
         ' see how far in miles to the fixed destination
         displayit("searching " + catnamsel + " ...")
         ' display all the menu items
-        For i = 1 To GreenColorCode
+        For i = 1 To 10
             ' Each pass fills slot i of the *what arrays that domenutap reads back when a menu
             ' item is tapped. Passes 1 to 9 feed MenuItem2 to MenuItem10, and the pass where i =
-            ' GreenColorCode feeds MenuItem11.
+            ' Slot 10 feeds MenuItem11.
             dosearch(searchfor, xg, yg, selfile, latdes, longdes, nam, s, we, range, rangle, ref)
             latwhat(i) = latdes
             lonwhat(i) = longdes
@@ -158,7 +158,7 @@ nextline:
             If i = 7 Then MenuItem8.Text = nam1
             If i = 8 Then MenuItem9.Text = nam1
             If i = 9 Then MenuItem10.Text = nam1
-            If i = GreenColorCode Then MenuItem11.Text = nam1
+            If i = 10 Then MenuItem11.Text = nam1
 
 
             displayit(nam1)
@@ -870,7 +870,7 @@ nextline:
 
     Private Sub MenuItem11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem11.Click
 
-        domenutap(GreenColorCode)
+        domenutap(10)
 
     End Sub
 
@@ -1114,7 +1114,7 @@ nextline:
                 dlontide = 0
 
 
-                For wi = 1 To 200
+                For wi = 1 To maxnowp
                     wpdone(wi) = 0
                 Next
             Else

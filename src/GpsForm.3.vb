@@ -245,7 +245,7 @@ Partial Public Class GpsForm
         'dialbut
         '
         Me.dialbut.Font = New System.Drawing.Font("Tahoma", 7.0!, System.Drawing.FontStyle.Regular)
-        Me.dialbut.Location = New System.Drawing.Point(GreenColorCode, 223)
+        Me.dialbut.Location = New System.Drawing.Point(10, 223)
         Me.dialbut.Name = "dialbut"
         Me.dialbut.Size = New System.Drawing.Size(80, 20)
         Me.dialbut.TabIndex = 35
@@ -294,7 +294,7 @@ Partial Public Class GpsForm
         'recftxt
         '
         Me.recftxt.Font = New System.Drawing.Font("Arial", 10.0!, System.Drawing.FontStyle.Regular)
-        Me.recftxt.Location = New System.Drawing.Point(GreenColorCode, 0)
+        Me.recftxt.Location = New System.Drawing.Point(10, 0)
         Me.recftxt.Name = "recftxt"
         Me.recftxt.Size = New System.Drawing.Size(88, 22)
         Me.recftxt.TabIndex = 84
@@ -409,7 +409,7 @@ Partial Public Class GpsForm
         Me.instru.BackColor = System.Drawing.Color.DarkBlue
         Me.instru.Location = New System.Drawing.Point(0, 0)
         Me.instru.Name = "instru"
-        Me.instru.Size = New System.Drawing.Size(GreenColorCode, GreenColorCode)
+        Me.instru.Size = New System.Drawing.Size(10, 10)
         Me.instru.Visible = False
         '
         'butmaint

@@ -3,7 +3,6 @@ Imports System.IO
 Partial Public Class GpsForm
     Inherits Form
 
-    Private Const GreenColorCode As Integer = 10
     Private _lastNearestNode As Long
     Private _noRoadsLatitude As Single
     Private _lastGpsTimeText As String

@@ -394,7 +394,7 @@ Partial Public Class GpsForm
         End If
         dsize.Text = dwidth & "x" & dheight
         _vgaFactor = 1
-        If dwidth >= 240 And dheight > maxmapn Then _vgaFactor = 2
+        If dwidth >= 240 And dheight > 600 Then _vgaFactor = 2
         If dwidth >= 320 And dheight > 370 Then _vgaFactor = 2
         ' For example, a width of 480 at factor 2 gives 1.
         chafac = dwidth / (240 * _vgaFactor)

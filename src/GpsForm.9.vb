@@ -36,9 +36,9 @@ Partial Public Class GpsForm
             Dim l As Single = 6
             Dim bp As New Pen(Color.Black, 3)
             Dim wp As New Pen(Color.White, 1)
-            ' The loop always covers slots 1 to GreenColorCode, whatever the number of near items.
+            ' The loop always covers slots 1 to 10, whatever the number of near items.
             ' latwhat, lonwhat and morewhat must therefore have those indices.
-            For n = 1 To GreenColorCode Step 1
+            For n = 1 To 10 Step 1
                 lat = latwhat(n)
                 lon = lonwhat(n)
                 mapll2xdyd(lat, lon, x, y)
@@ -305,10 +305,10 @@ Partial Public Class GpsForm
                 forcemaprefresh()
             End If
         Else
-            ' At most GreenColorCode bearings are kept, in slots 1 to GreenColorCode, with slot 0
+            ' At most 10 bearings are kept, in slots 1 to 10, with slot 0
             ' unused. When the list is full the oldest is dropped by shifting every entry down one
             ' slot. The map is then refreshed so the dropped line disappears from the image.
-            If _dfbCount = GreenColorCode Then
+            If _dfbCount = 10 Then
                 For n = 1 To _dfbCount - 1 Step 1
                     _dfbLatitudes(n) = _dfbLatitudes(n + 1)
                     londfb(n) = londfb(n + 1)
@@ -403,7 +403,7 @@ Partial Public Class GpsForm
             ' values, the car is not redrawn. It is only made visible again, and that only while
             ' hidecar is 0.
             If mapn = _lastCarMap And x = _lastCarX And y = _lastCarY And _ownHeading = _lastCarHeading And platform = _lastCarPlatform Then
-                If x > GreenColorCode And y > GreenColorCode Then
+                If x > 10 And y > 10 Then
                     CarPicture.Visible = True
                 End If
                 Exit Sub
@@ -487,10 +487,10 @@ Partial Public Class GpsForm
         End If
 
         CarPicture.Image = carbit
-        ' The car is hidden first and shown only when its pixel lies more than GreenColorCode
+        ' The car is hidden first and shown only when its pixel lies more than 10
         ' pixels from the top and left edges and hidecar is 0.
         CarPicture.Visible = False
-        If x > GreenColorCode And y > GreenColorCode Then
+        If x > 10 And y > 10 Then
             If hidecar = 0 Then
                 CarPicture.Visible = True
             End If

@@ -5,7 +5,6 @@ Partial Public Class GpsForm
     Inherits Form
 
     Private Const maxmapn As Integer = 600
-    Private _cycleSpeed As Single
 
 #Region "gpss 10"
     Public Sub drawcurpos()
@@ -194,10 +193,9 @@ Partial Public Class GpsForm
         'set-up the destination selection grid
         On Error Resume Next
         Dim j, k As Integer
-        Dim a, w As String
-        a = _dataPath & "MAPS.CCC"
+        Dim w As String
         Dim r As StreamReader
-        r = File.OpenText(a)
+        r = File.OpenText(_dataPath & "MAPS.CCC")
         ' The first line is the number of squares, filled from index 1. Each later line gives
         ' letters, then x and y, both multiplied by 100.
         SquareCount = r.ReadLine

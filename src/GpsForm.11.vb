@@ -10,7 +10,7 @@ Partial Public Class GpsForm
 
         Dim t As String
         Dim i, j As Integer
-        Dim h, xxi, yyi As Single
+        Dim h, xxi As Single
         Dim z As String
         Dim fixs As Integer
 
@@ -55,12 +55,10 @@ Partial Public Class GpsForm
                 ' cos(latitude). Width 0.2 at latitude 60 gives longitude ±0.1 and latitude ±0.05.
                 h = mapwidth(mapn) / 2
                 xxi = Cos(latpos * 3.14159 / 180)
-                yyi = MapPicture.Width / MapPicture.Height
                 maplon1 = lonpos - h
                 maplon2 = lonpos + h
                 maplat1 = latpos - h * xxi
                 maplat2 = latpos + h * xxi
-                yyi = MapPicture.Width / MapPicture.Height
                 ' Sound queueing is turned off so the announcement plays at once, and is restored
                 ' afterwards.
                 fixs = usesoundq

@@ -412,8 +412,7 @@ Partial Public Class GpsForm
         ' A button press stops help and any playing announcement.
         lastbutton = n : stophelp = 1 : If wawinprogress > 0 Then stopwaw = 1
 
-        Dim s As String = _dataPath & "click.wav"
-        PlaySound(s, 0, SND_NOWAIT)
+        PlaySound(_dataPath & "click.wav", 0, SND_NOWAIT)
         If xmode > 0 Then ttap = seconds()
     End Sub
 End Class

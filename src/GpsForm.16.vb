@@ -657,11 +657,9 @@ Partial Public Class GpsForm
         On Error Resume Next
         Dim inifile As String
         Dim base As String
-        Dim xpath As String
         inifile = System.Reflection.Assembly.GetExecutingAssembly().Location
         base = Path.GetDirectoryName(inifile)
-        xpath = base & Path.DirectorySeparatorChar
-        thisdir = xpath
+        thisdir = base & Path.DirectorySeparatorChar
         Exit Function
     End Function
 

@@ -84,7 +84,7 @@ Partial Public Class GpsForm
         Dim p As Single
         Dim lonl As Single
         Dim latl As Single
-        Dim Rt2 As Single, tdiag As Single, tdiag2 As Single
+        Dim tdiag As Single, tdiag2 As Single
         Dim t2u As String, t2 As String
         Dim tlr As String, tur As String, tdirr As String
         Dim tgr As String
@@ -885,11 +885,6 @@ Partial Public Class GpsForm
 
         'Next also give the direction to here from there (i.e. where we are)
         at1 = disbox
-        Dim Out1 As String
-        Dim Dg1 As Integer
-        Dg1 = Len(at1)
-
-        Out1 = disboxbig
         Dim dirtxt2 As String, oc2txt As String
 
         getsaydirect(ocdest, o2c, dirtxt2, oc2txt)
@@ -899,15 +894,15 @@ Partial Public Class GpsForm
         If xmode = 0 Then
             ' A heading of -1 means none is known, so the clock direction is left off.
             If _ownHeading <> -1 Then
-                addshowsay(Out1 + " " + o2c)
+                addshowsay(disboxbig + " " + o2c)
             Else
-                addshowsay(Out1)
+                addshowsay(disboxbig)
             End If
         Else
             If hdgx <> -1 Then
-                addshowsay(Out1 + " " + o2c)
+                addshowsay(disboxbig + " " + o2c)
             Else
-                addshowsay(Out1)
+                addshowsay(disboxbig)
             End If
         End If
 

@@ -43,17 +43,17 @@ Inherits System.Windows.Forms.Form
     Dim gref(MAXNREF) As String, _referenceX(MAXNREF) As Single, _referenceY(MAXNREF) As Single, cref(MAXNREF) As String, tref(MAXNREF) As String
     Dim _categoryCodes(maxncc), ccname(maxncc) As String
     Dim mapbit As New System.Drawing.Bitmap(800, 800)
-    Dim mapg As Graphics = Graphics.FromImage(CType(mapbit, Image))
+    Dim mapg As Graphics = Graphics.FromImage(mapbit)
     Dim carbit As New System.Drawing.Bitmap(24, 24)
-    Dim carg As Graphics = Graphics.FromImage(CType(carbit, Image))
+    Dim carg As Graphics = Graphics.FromImage(carbit)
     Dim curposbit As New System.Drawing.Bitmap(24, 24)
-    Dim curposg As Graphics = Graphics.FromImage(CType(curposbit, Image))
+    Dim curposg As Graphics = Graphics.FromImage(curposbit)
     Dim findspotbit As New System.Drawing.Bitmap(12, 12)
-    Dim findspotg As Graphics = Graphics.FromImage(CType(findspotbit, Image))
+    Dim findspotg As Graphics = Graphics.FromImage(findspotbit)
     Dim cprbit As New System.Drawing.Bitmap(640, 100)
-    Dim _copyrightGraphics As Graphics = Graphics.FromImage(CType(cprbit, Image))
+    Dim _copyrightGraphics As Graphics = Graphics.FromImage(cprbit)
     Dim instrubit As New System.Drawing.Bitmap(200, 200)
-    Dim instrug As Graphics = Graphics.FromImage(CType(instrubit, Image))
+    Dim instrug As Graphics = Graphics.FromImage(instrubit)
     'What's here variables
     Dim _gazetteerLatitudes(MAXGTX), longtx(MAXGTX) As Single
     Dim _gazetteerCategories(MAXGTX), _gazetteerNames(MAXGTX), _gazetteerRefs(MAXGTX) As String
@@ -63,12 +63,12 @@ Inherits System.Windows.Forms.Form
     Dim _rgiWavFiles(_maxRgiCount) As String, bmprgi(_maxRgiCount) As String, _rgiTexts(_maxRgiCount) As String
     Dim latrgi(_maxRgiCount) As Single, lonrgi(_maxRgiCount) As Single
     Dim rgibit As New System.Drawing.Bitmap(240, 240)
-    Dim rgig As Graphics = Graphics.FromImage(CType(rgibit, Image))
+    Dim rgig As Graphics = Graphics.FromImage(rgibit)
     ''' <summary>
     ''' The width is tied to MAXNREF, so changing that constant also resizes this bitmap.
     ''' </summary>
     Dim tmpbit As New System.Drawing.Bitmap(MAXNREF, 30)
-    Dim _tempGraphics As Graphics = Graphics.FromImage(CType(tmpbit, Image))
+    Dim _tempGraphics As Graphics = Graphics.FromImage(tmpbit)
 #End Region
 
 End Class

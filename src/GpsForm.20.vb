@@ -3,7 +3,6 @@ Option Explicit On
 Partial Public Class GpsForm
 	Inherits System.Windows.Forms.Form
 
-    Dim _hitCount As Integer
 
     Public Sub calcandsayeta()
         On Error Resume Next
@@ -12,7 +11,6 @@ Partial Public Class GpsForm
             calceta()
             Dim ha, ma, hf, mf As String
             Dim blaa As String
-            blaa = timeta
             ' timeta is "hh:mm": characters 1-2 are the hour, 4-5 the minutes.
             ha = Mid(timeta, 1, 2)
 
@@ -429,9 +427,7 @@ Partial Public Class GpsForm
 
 
             While Not ss.EndOfStream
-                Dim ts As String
-                ts = ss.ReadLine()
-                t = ts
+                t = ss.ReadLine()
                 ' A blank line ends the phrase file; later entries are never read.
                 If Len(Trim(t)) = 0 Then Exit While
 
@@ -536,17 +532,12 @@ exidd:
     End Sub
     Public Sub playwav(ByVal wavfile As String)
         On Error Resume Next
-        Dim ccs As Integer
-        Dim ch As String
-        ccs = 0
         ' The language folder is tried first, then _dataPath. Paths are joined directly, so both
         ' must end in a separator.
         If System.IO.File.Exists(lanpath & wavfile) Then
-            ch = lanpath & wavfile
-            PlaySound(ch, 0, ccs)
+            PlaySound(lanpath & wavfile, 0, SND_SYNC)
         Else
-            ch = _dataPath & wavfile
-            PlaySound(ch, 0, ccs)
+            PlaySound(_dataPath & wavfile, 0, SND_SYNC)
         End If
 
     End Sub

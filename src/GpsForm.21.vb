@@ -270,7 +270,7 @@ Partial Public Class GpsForm
         Call displayit(sout)
         Dim oldbit As Bitmap = mapbit
         mapbit = New Bitmap(_dataPath & mapbmp)
-        map = Graphics.FromImage(CType(mapbit, Image))
+        map = Graphics.FromImage(mapbit)
         Dim txt1 As System.IO.StreamReader
         txt1 = System.IO.File.OpenText(_dataPath & selfile)
         tstr = txt1.ReadLine()                      'the first line is the count

@@ -289,8 +289,7 @@ Partial Public Class GpsForm
 
 	Private Sub map_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MapPicture.MouseDown
 		On Error Resume Next
-		Dim qx As Single, qy As Single
-		qx = e.X : qy = e.Y : domaptap(qx, qy)
+		domaptap(e.X, e.Y)
 	End Sub
 
 	Sub AdjustForHawaii(ByRef lat As Single, ByRef lon As Single)

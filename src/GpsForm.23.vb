@@ -303,7 +303,6 @@ data0:
                     Dim rsz As Integer
                     PenSz = CInt(Mid(s1, trh + 1, 2))
                     rsz = CInt(Mid(s1, trh + 3, 2))
-                    PenSz = CInt(PenSz)
                     RoadColor = vcolor(rsz) : Dim rp As New Pen(RoadColor, PenSz)
                     Dim rdpsz As Single = PenSz / 4 : Dim rb As New Pen(RoadColor, PenSz / 2)
                     If Mid(s1, trh + 5, 1) = "_" Then RoadStyle = 0
@@ -351,7 +350,6 @@ data0:
                 Else 'draw placenames
                     Dim rsz As Single
                     rsz = Val(Mid$(s1, trh + 1, 2))
-                    rsz = CSng(rsz)
                     labelcolour = CInt(Val(Mid(s1, trh + 3, 2)))
                     diflat = latadd * 50 / dheight
                     diflaom = (maplon2 - maplon1) * 50 / dwidth

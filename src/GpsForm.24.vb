@@ -330,7 +330,6 @@ Partial Public Class GpsForm
 
         'display names from list at start of session
         On Error GoTo L0
-        Dim i As Integer
         Dim dislev As Integer, basey As Single
         Dim nam As String
         Dim lat11 As Single
@@ -340,8 +339,6 @@ Partial Public Class GpsForm
         ' gives dislev 12 and basey 3.5; non-numeric text gives 0.
         basey = Val(Mid(namestyle, 4, 2)) / 10.0#
         dislev = Val(Mid(namestyle, 2, 2))
-        i = 8
-        i = 0
 
         ' Walks every whole-degree tile between the map bounds; if a second bound is below the
         ' first, that loop runs zero times.

@@ -244,9 +244,7 @@ Partial Public Class GpsForm
         gotconnect = 0
         dialstat.BackColor = Color.Red
 
-        Dim tt As String
-        tt = dialatdt + vbCr
-        comm2.Write(tt)
+        comm2.Write(dialatdt + vbCr)
 
 
         displayit("calling " + dialname + " ...")
@@ -268,9 +266,7 @@ Partial Public Class GpsForm
         gotconnect = 0
         dialstat.BackColor = Color.Red
 
-        Dim tt As String
-        tt = dialatdt + vbCr
-        comm2.WriteLine(tt)
+        comm2.WriteLine(dialatdt + vbCr)
 
 
         displayit("calling " + dialname + " ...")

@@ -7,8 +7,6 @@ Partial Public Class GpsForm
     Private _noRoadsLatitude As Single
     Private _lastGpsTimeText As String
     Private _mapPixelY As Single
-    Private _altitude As Single
-    Private ReservedOffsetY As Single
 
     Public Sub geocache()
         'converts a geocaching.loc to a DRABEDEX GTX file

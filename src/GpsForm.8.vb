@@ -3,7 +3,6 @@ Imports System.IO
 Partial Public Class GpsForm
     Inherits System.Windows.Forms.Form
 
-    Dim _scaleFactor As Single
     Dim _mapPixelX As Single
 
     ''' <summary>
@@ -403,7 +402,7 @@ Partial Public Class GpsForm
 
     Public Sub sayhello()
         Dim tim As Integer
-        Dim res, txt As String
+        Dim res As String
         On Error Resume Next
         ' Later tests override earlier ones: 5 to 11 gives morning, 12 to 17 afternoon, 18 to 21
         ' evening, and otherwise hello.
@@ -413,8 +412,7 @@ Partial Public Class GpsForm
         If tim >= 12 Then res = "goodafte"
         If tim >= 18 Then res = "goodeven"
         If tim >= 22 Then res = "hello"
-        txt = res & ".wav"
-        playwav(txt)
+        playwav(res & ".wav")
     End Sub
 
     Public Sub logoscreen()

@@ -8,15 +8,11 @@ Inherits System.Windows.Forms.Form
     End Sub
 
     Public Shared Sub Main()
-        ' Naming the class here uses the Visual Basic default form instance, so the running form
-        ' is the same object that other code reaches through the name GpsForm.
         Application.Run(GpsForm)
     End Sub
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' Managed components are released only on an explicit Dispose. Finalizer calls pass False
-        ' and skip this. The null check covers a form that never created a container.
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
@@ -25,10 +21,6 @@ Inherits System.Windows.Forms.Form
 
 #Region "Global Variables"
     Dim homebmpn(6), homewavn(6), homegn(6), homenamn(6) As String
-    ''' <summary>
-    ''' VB array bounds are inclusive upper indices, so 5000 gives 5001 slots, 0 to 5000. Every
-    ''' array here follows this rule.
-    ''' </summary>
     Dim latnode(5000), lonnode(5000) As Single, nextnode(5000) As Long
     Dim _dfbLatitudes(10), londfb(10), _dfbBearings(10) As Single, wpdone(maxnowp) As Integer
     Dim _mapLat1(maxmapn), _mapLat2(maxmapn), _mapLon1(maxmapn), _mapLon2(maxmapn) As Single, mapname(maxmapn), desname(maxmapn), mapwaw(maxmapn) As String
@@ -36,9 +28,6 @@ Inherits System.Windows.Forms.Form
     Dim SquareX(90), SquareY(90) As Single, SquareLetters(90) As String
     Dim lathp(100), lonhp(100) As Single, soundsmade(100) As String, soundq(100) As String
     Dim latwarn(maxwarn), lonwarn(maxwarn) As Single, namwarn(maxwarn) As String
-    ''' <summary>
-    ''' An upper index, so the reference arrays hold 401 entries.
-    ''' </summary>
     Public Const MAXNREF As Integer = 400
     Dim gref(MAXNREF) As String, _referenceX(MAXNREF) As Single, _referenceY(MAXNREF) As Single, cref(MAXNREF) As String, tref(MAXNREF) As String
     Dim _categoryCodes(maxncc), ccname(maxncc) As String

@@ -11,8 +11,8 @@ Partial Public Class GpsForm
         On Error Resume Next
         buttonfeedback(0)
 
-        ' Each press steps the speed 4, 2, 1, 0 (pause), -1, -2, -4. A value between 0 and 1
-        ' matches no branch and is left as it is.
+        ' Each press steps the speed 4, 2, 1, 0 (pause), -1, -2, -4 and so on. A value between
+        ' 0 and 1 matches no branch and is left as it is.
         If playspeed > 1 Then
             playspeed *= 0.5!
             displayit("x" & Str(playspeed) & " >>")

@@ -42,7 +42,7 @@ Partial Public Class GpsForm
 
         lanpath = _dataPath
 
-        ' SKIP22.TXT, AUTOPDAT.TXT, NOEXPERI.CFG, METRIC.CFG and NAUTICAL.CFG act only by being
+        ' SKIP22.TXT, NOEXPERI.CFG, METRIC.CFG and NAUTICAL.CFG act only by being
         ' present; their contents are never read.
         If File.Exists(_dataPath + "SKIP22.TXT") Then
             skip22 = 1
@@ -210,8 +210,8 @@ Partial Public Class GpsForm
             Dim rline As String
             rline = mefile.ReadLine
             getval(rline, mapedges)
-            ' mapmargin is set before the read, so it stays 20 if the second line is absent or its
-            ' read fails.
+            ' mapmargin is set before the read, so it stays 20 if the read fails; a missing second
+            ' line gives 0.
             mapmargin = 20
             rline = mefile.ReadLine
             getval(rline, mapmargin)

@@ -11,11 +11,6 @@ Partial Public Class GpsForm
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
-    ''' <summary>
-    ''' Controls declared WithEvents: every Handles clause on one of these names follows whatever
-    ''' instance the field holds, so assigning a new control moves its handlers with it, and setting
-    ''' the field to Nothing detaches them.
-    ''' </summary>
     Friend WithEvents bmenu As System.Windows.Forms.PictureBox
     Friend WithEvents saytxt As System.Windows.Forms.Label
     Friend WithEvents desti As System.Windows.Forms.PictureBox
@@ -29,18 +24,9 @@ Partial Public Class GpsForm
     Friend WithEvents butcat As System.Windows.Forms.PictureBox
     Friend WithEvents MapPicture As System.Windows.Forms.PictureBox
     Friend WithEvents dtropt As System.Windows.Forms.CheckBox
-    ''' <summary>
-    ''' SerialPort raises DataReceived and ErrorReceived on a thread-pool thread, not the UI thread,
-    ''' so a handler for this port must go through Invoke or BeginInvoke before it touches any
-    ''' control on the form.
-    ''' </summary>
     Friend WithEvents comm1 As System.IO.Ports.SerialPort
     Friend WithEvents dialbut As System.Windows.Forms.Button
     Friend WithEvents dialbut2 As System.Windows.Forms.Button
-    ''' <summary>
-    ''' A Windows Forms timer ticks on the UI thread through the message loop, so a slow Tick
-    ''' handler freezes the form, and ticks cannot overlap unless the handler pumps messages itself.
-    ''' </summary>
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
     Friend WithEvents bbusy As System.Windows.Forms.Button
     Friend WithEvents dsize As System.Windows.Forms.Label
@@ -58,9 +44,6 @@ Partial Public Class GpsForm
     Friend WithEvents Timer2 As System.Windows.Forms.Timer
     Friend WithEvents compars2 As System.Windows.Forms.TextBox
     Friend WithEvents comcmd2 As System.Windows.Forms.Button
-    ''' <summary>
-    ''' Same threading rule as comm1: events from this second port arrive off the UI thread.
-    ''' </summary>
     Friend WithEvents comm2 As System.IO.Ports.SerialPort
     Friend WithEvents CarPicture As System.Windows.Forms.PictureBox
     Friend WithEvents instru As System.Windows.Forms.PictureBox
@@ -145,25 +128,12 @@ Partial Public Class GpsForm
     Friend WithEvents NoButton As System.Windows.Forms.Button
 
 #Region "Common part"
-    ''' <summary>
-    ''' SystemParametersInfo actions for the battery and external-power idle timeouts; the GET
-    ''' actions write the current value back through lpvParam, which is why that parameter is ByRef.
-    ''' </summary>
     Public Const SPI_SETBATTERYIDLETIMEOUT As Integer = 251
     Public Const SPI_GETBATTERYIDLETIMEOUT As Integer = 252
     Public Const SPI_SETEXTERNALIDLETIMEOUT As Integer = 253
     Public Const SPI_GETEXTERNALIDLETIMEOUT As Integer = 254
-    ''' <summary>
-    ''' Coredll.dll is the Windows CE system library. A Declare is bound on its first call, not when
-    ''' the form loads, so on a system without this library only the call itself throws
-    ''' DllNotFoundException. The function returns zero on failure.
-    ''' </summary>
     Public Declare Function SystemParametersInfo Lib "Coredll.dll" Alias "SystemParametersInfoW" (ByVal uAction As Integer, ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As Integer
 
-    ''' <summary>
-    ''' These flags are combined with Or into the third PlaySound argument. A Const without As takes
-    ''' the type of its literal, Integer here.
-    ''' </summary>
     Public Const SND_SYNC = &H0 ' play synchronously (default)
     Public Const SND_ASYNC = &H1 ' play asynchronously
     Public Const SND_NODEFAULT = &H2 ' silence (!default) if sound not found
@@ -173,29 +143,10 @@ Partial Public Class GpsForm
     Public Const SND_ALIAS = &H10000 ' name is a Win.ini [sounds] entry
     Public Const SND_ALIAS_ID = &H110000 ' name is a WIN.INI [sounds] entry identifier
     Public Const SND_FILENAME = &H20000 ' name is a file name
-    ''' <summary>
-    ''' &amp;H40004 is &amp;H40000 Or SND_MEMORY (&amp;H4), so testing a flag word with And
-    ''' SND_MEMORY is also true when SND_RESOURCE is set.
-    ''' </summary>
     Public Const SND_RESOURCE = &H40004
-    ''' <summary>
-    ''' With SND_FILENAME the first argument is a path to a wave file, and SND_NODEFAULT turns a
-    ''' missing file into silence instead of the system default sound. SND_ASYNC returns at once,
-    ''' while SND_SYNC blocks the calling thread, the UI thread if called from a handler, until the
-    ''' sound ends. The result is False when nothing could be played.
-    ''' </summary>
     Public Declare Function PlaySound Lib "coredll.dll" (ByVal filename As String, ByVal hmodule As IntPtr, ByVal dword As Integer) As Boolean
 
-    ''' <summary>
-    ''' Synthesises a key press or release as though it came from the keyboard; a Declare inside a
-    ''' class with no access modifier is Public.
-    ''' </summary>
     Declare Sub keybd_event Lib "coredll.dll" (ByVal bVK As Byte, ByVal bScan As Byte, ByVal dwFlags As Integer, ByVal dwExtraInfo As IntPtr)
-    ''' <summary>
-    ''' String fields start as Nothing. The &amp; operator and Len treat Nothing like an empty
-    ''' string, but calling an instance member such as Length or Trim on one throws
-    ''' NullReferenceException.
-    ''' </summary>
     Private mextras As String
     Private skip22 As Integer
     Private _dataPath As String
@@ -237,10 +188,6 @@ Partial Public Class GpsForm
     Private onmetrica As Integer
     Private climbrate As Single
     Private Declare Function GetDC Lib "coredll.dll" (ByVal hWnd As IntPtr) As IntPtr
-    ''' <summary>
-    ''' dwRop is the raster-operation code that decides how source and destination pixels are
-    ''' combined.
-    ''' </summary>
     Private Declare Function BitBlt Lib "coredll.dll" (ByVal hDestDC As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal nWidth As Integer, ByVal nHeight As Integer, ByVal hSrcDC As IntPtr, ByVal xSrc As Integer, ByVal ySrc As Integer, ByVal dwRop As Integer) As Integer
     Private searchtxt As String
     Private _hasSensitiveAreaFile As Integer
@@ -437,10 +384,6 @@ Partial Public Class GpsForm
     Private tranphrase As String
 
     Private platform As Integer
-    ''' <summary>
-    ''' These platform kinds are variables, not constants, so each starts at 0; until they are given
-    ''' distinct values, platform compares equal to every one of them at once.
-    ''' </summary>
     Private LANDVEHICLE As Integer
     Private BOAT As Integer
     Private AIRCRAFT As Integer
@@ -460,10 +403,6 @@ Partial Public Class GpsForm
     Private usecomma As Integer
     Private timeta As String
     Private timetil As String
-    ''' <summary>
-    ''' A Date field starts at Date.MinValue, not at the current time, so differences taken against
-    ''' it before assignment span the whole calendar range.
-    ''' </summary>
     Private timefuture As Date
     Private speedtext As String
     Private showloading As Integer
@@ -533,10 +472,6 @@ Partial Public Class GpsForm
     Private tlastcam As Single
     Private lastnamcam As String
     Private nwarncam As Integer
-    ''' <summary>
-    ''' Public constants are visible to other classes and are copied into the calling code as
-    ''' literal values, so changing one affects every caller only once that code is rebuilt.
-    ''' </summary>
     Public Const maxwarn = 16000
 
 
@@ -567,10 +502,6 @@ Partial Public Class GpsForm
     Private language As Integer
     Private lastlanguage As Integer
     Private syntax As Integer
-    ''' <summary>
-    ''' Same for the language codes: all four start at 0, so until they are assigned, language
-    ''' matches English, Japanese, German and Portuguese alike.
-    ''' </summary>
     Private English As Integer
     Private Japanese As Integer
     Private German As Integer
@@ -594,10 +525,6 @@ Partial Public Class GpsForm
     Private selfile As String
     Private catnamsel As String
     Private selwave As String
-    ''' <summary>
-    ''' _gtxCount is a Long while MAXGTX is an Integer constant; a comparison widens the constant to
-    ''' Long, so mixing the two raises no overflow.
-    ''' </summary>
     Private _gtxCount As Long
     Private Const MAXGTX = 30000
 

@@ -10,7 +10,7 @@ Partial Public Class GpsForm
             clrshowsay()
             calceta()
             Dim ha, ma, hf, mf As String
-            Dim blaa As String
+            Dim tiltxt As String
             ' timeta is "hh:mm": characters 1-2 are the hour, 4-5 the minutes.
             ha = Mid(timeta, 1, 2)
 
@@ -19,13 +19,13 @@ Partial Public Class GpsForm
             End If
 
             mf = Mid(timeta, 4, 2)
-            blaa = timetil
-            ma = Len(blaa)
-            hf = Mid(blaa, ma, 1)
-            blaa = Mid(blaa, 1, ma - 1)
+            tiltxt = timetil
+            ma = Len(tiltxt)
+            hf = Mid(tiltxt, ma, 1)
+            tiltxt = Mid(tiltxt, 1, ma - 1)
             Dim to_display As String
             to_display = "ETA is " & timeta
-            to_display = to_display & " in " & blaa
+            to_display = to_display & " in " & tiltxt
             If hf = "s" Then to_display = to_display & " seconds"
             If hf = "m" Then to_display = to_display & " minutes"
             If hf = "h" Then to_display = to_display & " hours"
@@ -41,7 +41,7 @@ Partial Public Class GpsForm
                 End If
                 sayinteger(mf)
                 sound("In.wav")
-                saynumber(blaa)
+                saynumber(tiltxt)
                 If hf = "s" Then sound("seconds.wav")
                 If hf = "m" Then sound("minutes.wav")
                 If hf = "h" Then sound("hours.wav")
@@ -411,8 +411,8 @@ Partial Public Class GpsForm
         Dim i, l, po, php As Integer
         Dim wordstart, wordend As Integer
 
-        Dim blaa As String
-        blaa = tin
+        Dim ttrans As String
+        ttrans = tin
 
         ' Language 0 returns the text untouched, without the space collapsing at the end.
         If language = 0 Then
@@ -437,29 +437,29 @@ Partial Public Class GpsForm
                     t_to = Mid(t, i + 1, Len(t) - Len(t_fr) - 1)
                     ' A line matching the whole text, ignoring case, replaces all of it and ends
                     ' the search.
-                    If t_fr = LCase(blaa) Then
-                        blaa = t_to
+                    If t_fr = LCase(ttrans) Then
+                        ttrans = t_to
                         ss.Close()
                         GoTo exidd
                     End If
                     php = 1
                     Do
                         ' Later lines see text already changed by earlier ones.
-                        po = InStr(php, LCase(blaa), t_fr)
+                        po = InStr(php, LCase(ttrans), t_fr)
                         If po > 0 Then
                             wordstart = 0
                             If po = 1 Then
                                 wordstart = 1
-                            ElseIf Mid(blaa, po - 1, 1) = " " Then
+                            ElseIf Mid(ttrans, po - 1, 1) = " " Then
                                 wordstart = 1
                             End If
                             wordend = 0
                             ' A match counts as a whole word if it starts the text or follows a
                             ' space, and ends before a space or leaves at most one character.
                             ' "north" at 4 in "go north." qualifies, since 4 + 5 >= 9.
-                            If po + Len(t_fr) >= Len(blaa) Then
+                            If po + Len(t_fr) >= Len(ttrans) Then
                                 wordend = 1
-                            ElseIf Mid(blaa, po + Len(t_fr), 1) = " " Then
+                            ElseIf Mid(ttrans, po + Len(t_fr), 1) = " " Then
                                 wordend = 1
                             End If
                         End If
@@ -467,15 +467,15 @@ Partial Public Class GpsForm
 
                         If po > 0 And wordstart = 1 And wordend = 1 Then
                             If po = 1 Then
-                                dum = t_to & Mid(blaa, Len(t_fr) + 1, Len(blaa) - Len(t_fr))
+                                dum = t_to & Mid(ttrans, Len(t_fr) + 1, Len(ttrans) - Len(t_fr))
                             Else
-                                dum = Mid(blaa, 1, po - 1) & t_to & Mid(blaa, po + Len(t_fr), Len(blaa) - Len(t_fr) - po + 1)
+                                dum = Mid(ttrans, 1, po - 1) & t_to & Mid(ttrans, po + Len(t_fr), Len(ttrans) - Len(t_fr) - po + 1)
                             End If
-                            blaa = dum
+                            ttrans = dum
                         End If
 
                         php = po + Len(t_fr)
-                    Loop While php < Len(blaa) And po > 0
+                    Loop While php < Len(ttrans) And po > 0
 
 
                 End If
@@ -485,18 +485,18 @@ Partial Public Class GpsForm
         End If
 
 exidd:
-        dum = blaa
-        blaa = ""
+        dum = ttrans
+        ttrans = ""
 
         ' A space followed by another space is dropped, so runs of spaces collapse to one: "a  b"
         ' becomes "a b".
         For l = 1 To Len(dum) - 1
             If Not Mid(dum, l, 2) = "  " Then
-                blaa = blaa & Mid(dum, l, 1)
+                ttrans = ttrans & Mid(dum, l, 1)
             End If
         Next l
-        blaa = blaa & Mid(dum, Len(dum), 1)
-        tout = blaa
+        ttrans = ttrans & Mid(dum, Len(dum), 1)
+        tout = ttrans
     End Sub
 
     Public Sub endphrase()
@@ -661,17 +661,17 @@ exidd:
         Dim x As Single = -250
         Dim y As Single = 950
         Dim x2I, y2I As String
-        Dim blaa As String
+        Dim gridtxt As String
         i = 0
-        blaa = gridin
-        blaa = Trim(blaa.ToUpper)
-        l = Len(blaa)
+        gridtxt = gridin
+        gridtxt = Trim(gridtxt.ToUpper)
+        l = Len(gridtxt)
         ' Dispatch is on trimmed length; unhandled lengths leave lat and lon unchanged.
         If l = 6 Then
-            x = Val(Mid(blaa, 3, 2))
-            y = Val(Mid(blaa, 5, 2))
+            x = Val(Mid(gridtxt, 3, 2))
+            y = Val(Mid(gridtxt, 5, 2))
 
-            addzonexy(blaa, x, y)
+            addzonexy(gridtxt, x, y)
             XyGridToLatLon(x, y, lat, lon)
             Exit Sub
         End If
@@ -692,41 +692,41 @@ exidd:
         End If
 
         If l = 8 Then
-            x = Mid(blaa, 3, 3)
+            x = Mid(gridtxt, 3, 3)
             x = x / 10.0
-            y = Mid(blaa, 6, 3)
+            y = Mid(gridtxt, 6, 3)
             y = y / 10.0
             i = 1
         End If
         If l = 14 Then
-            x = Mid(blaa, 4, 5)
+            x = Mid(gridtxt, 4, 5)
             x = x / 1000.0
-            y = Mid(blaa, 10, 5)
+            y = Mid(gridtxt, 10, 5)
             y = y / 1000.0
             i = 1
         End If
         If l = 13 Or l = 7 Then
-            gridtoixy(blaa, x2I, y2I)
+            gridtoixy(gridtxt, x2I, y2I)
             ixytoll(x2I, y2I, lat, lon)
             Exit Sub
         End If
         If l = 10 Then
             ' e.g. "AB12345678" gives x = 12.34, y = 56.78.
-            x = Mid(blaa, 3, 4)
+            x = Mid(gridtxt, 3, 4)
             x = x / 100.0
-            y = Mid(blaa, 7, 4)
+            y = Mid(gridtxt, 7, 4)
             y = y / 100.0
             i = 1
         End If
         If l = 12 Then
-            x = Mid(blaa, 3, 5)
+            x = Mid(gridtxt, 3, 5)
             x = x / 1000.0
-            y = Mid(blaa, 8, 5)
+            y = Mid(gridtxt, 8, 5)
             y = y / 1000.0
             i = 1
         End If
         If i > 0 Then
-            addzonexy(blaa, x, y)
+            addzonexy(gridtxt, x, y)
             XyGridToLatLon(x, y, lat, lon)
         End If
     End Sub
